@@ -300,7 +300,7 @@ Partial Module modMain
                     End If
                 End If
                 If ImageExists(con, documentId, pageNumber) = False Then
-                    Images.StoreImage(img)
+                    ConversionStorage.DataController.Images.StoreImage(img)
                     UpdateDocPages(con, documentId, GetDocPages(con, documentId))
                 End If
             End If

@@ -169,8 +169,8 @@ Partial Module modMain
         Catch ex As Exception
             ' Failures outside the image step go straight to WriteConversionLog rather than
             ' through the logs list.
-            GlobalMethods.WriteConversionLog(logTemplate.DocNumber,
-                                             Nothing,
+            GlobalMethods.WriteConversionLog(0,
+                                             logTemplate.DocNumber,
                                              String.Empty,
                                              String.Empty,
                                              ex.Message,
@@ -569,8 +569,8 @@ Partial Module modMain
 
 
         Catch ex As Exception
-            GlobalMethods.WriteConversionLog(logTemplate.DocNumber,
-                                             Nothing,
+            GlobalMethods.WriteConversionLog(0,
+                                             logTemplate.DocNumber,
                                              String.Empty,
                                              String.Empty,
                                              ex.Message,

@@ -270,7 +270,7 @@ Partial Module modMain
 
             End If
         Catch ex As Exception
-            WriteConversionLog(generalLog.DocNumber, 0, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "Exception occurred creating birth record", ConversionSections.Birth.ToString(), EventType.Exception.ToString())
+            WriteConversionLog(0, generalLog.DocNumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "Exception occurred creating birth record", ConversionSections.Birth.ToString(), EventType.Exception.ToString())
         End Try
         ' This final flush picks up entries added after the mid-method flushes, such as image
         ' errors. Entries written through WriteConversionLog in the catch bypass this list.
@@ -592,7 +592,7 @@ Partial Module modMain
             End Try
 
         Catch ex As Exception
-            WriteConversionLog(generalLog.DocNumber, 0, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "Exception occurred creating death record", ConversionSections.Death.ToString(), EventType.Exception.ToString())
+            WriteConversionLog(0, generalLog.DocNumber, String.Empty, String.Empty, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "Exception occurred creating death record", ConversionSections.Death.ToString(), EventType.Exception.ToString())
         End Try
         If logs.Any() Then
             For Each log In logs

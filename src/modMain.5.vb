@@ -36,7 +36,7 @@ Partial Module modMain
             currentLog.DocNumber = docNumber
             Dim departmentID As Integer = 4
             Dim nDocID As Integer = GetDocID(sqlDestConnection, docNumber, departmentID)
-            If nDocID > 0 Then
+            If nDocID > 0 And results = "Add Records" Then
                 Dim workingDocNum As String = docNumber
                 Dim fixes = 0
                 While nDocID > 0
@@ -80,7 +80,7 @@ Partial Module modMain
                 Dim newInstrument As Instrument = instValidator.Validate
                 InsertInstrument(newInstrument)
                 Console.WriteLine("Added new doc type: " & instrumentName & " will need added to Real Property Dept")
-                validator.setInstrumentName(sqlDestConnection, instType, True, logs, currentLog)
+                validator.setInstrumentName(sqlDestConnection, instrumentName, True, logs, currentLog)
                 instID = GetInstID(sqlDestConnection, instrumentName)
                 If instID = 0 Then
                     instID = 1
@@ -146,11 +146,11 @@ Partial Module modMain
             End If
             validator.setPages(ParseInteger(GetDataField(odbcDataReader, "NumPages"), "NumPages", True, 0, logs, currentLog), True, logs, currentLog)
             validator.setNotes(GetDataField(odbcDataReader, docNotesField), logs, currentLog)
-            Dim instr As Instrument = validator.Validate(logs, currentLog)
+            Dim instr As Document = validator.Validate(logs, currentLog)
             Dim docId As Integer
             ' The validated paid amount decides whether receipt and fee rows are written in either
             ' mode.
-            Dim amountPaid As Decimal = instr.Paid
+            Dim amountPaid As Decimal = instr.FilingFee
             Dim documentID As String
             ' In update mode only a document already found under this number is changed. If none
             ' is found, nothing is written.
