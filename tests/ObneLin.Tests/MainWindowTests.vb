@@ -18,6 +18,7 @@ Public Class MainWindowTests
     Public Sub ConvertWithAnUnreachableDestinationLogsTheErrorAndKeepsTheWindow()
         Dim form = ObneLin.My.MyProject.Forms.frmMain
         form.Show()
+        form.txtSource.Text = "Driver=SQLite3;Database=" & IO.Path.GetTempFileName()
         form.txtDestination.Text = "Data Source=127.0.0.1,1;Initial Catalog=x;User ID=sa;Password=x;Connect Timeout=2"
         form.pnlSections.Controls.OfType(Of CheckBox)().First().Checked = True
         form.btnConvert.PerformClick()
