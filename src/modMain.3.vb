@@ -240,7 +240,7 @@ Partial Module modMain
 
                         Dim log As New ConversionLog() With {.DocID = docId, .DocNumber = documentNumber, .OriginalValue = String.Empty,
                                     .NewValue = childName, .Exception = name, .InnerException = String.Empty,
-                                    .Comment = "Birth Name Issue", .ConversionSection = ConversionSections.Marriage.ToString(), .Type = EventType.Invalid_Entry.ToString()}
+                                    .Comment = "Birth Name Issue", .ConversionSection = ConversionSections.Birth.ToString(), .Type = EventType.Invalid_Entry.ToString()}
                         logs.Add(log)
                     End If
                 Catch ex As Exception
