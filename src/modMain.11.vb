@@ -70,7 +70,7 @@ Partial Module modMain
                 Else
                     volume = ""
                 End If
-                page = page.TrimStart("0")
+                If page IsNot Nothing Then page = page.TrimStart("0")
 
                 Validator.setBook(volume, logs, logTemplate)
                 Validator.setVolume(book, logs, logTemplate)
@@ -175,8 +175,8 @@ Partial Module modMain
                                              String.Empty,
                                              ex.Message,
                                              If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()),
-                                             "Exception occurred creating death record",
-                                             GlobalMethods.ConversionSections.Death.ToString(),
+                                             "Exception occurred creating commissioners minutes record",
+                                             GlobalMethods.ConversionSections.ComissionersMinutes.ToString(),
                                              GlobalMethods.EventType.Exception.ToString())
 
         End Try
@@ -404,7 +404,7 @@ Partial Module modMain
                 Else
                     volume = ""
                 End If
-                page = page.TrimStart("0")
+                If page IsNot Nothing Then page = page.TrimStart("0")
 
                 Validator.setBook(volume, logs, logTemplate)
                 Validator.setVolume(book, logs, logTemplate)
