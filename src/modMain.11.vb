@@ -429,7 +429,7 @@ Partial Module modMain
                 Dim key As New ConversionKey()
                 key.DocID = documentID
                 key.DocumentID = docId
-                key.Department = "Death"
+                key.Department = "Military"
                 key.AttachmentID = String.Empty
                 DataController.ConversionKeyProvider.StoreConversionKey(key)
 
