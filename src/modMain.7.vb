@@ -685,7 +685,7 @@ Partial Module modMain
         Dim errorList = ""
         Dim partyName As String
 
-        Dim nameList As List(Of String)
+        Dim nameList As New List(Of String)
 
         ' And does not short-circuit, so on cancel one more row is read but not processed.
         While odbcReader.Read() And Not frmMain.CheckBoxCancel.Checked
@@ -697,14 +697,15 @@ Partial Module modMain
             imgLink = GetDataField(odbcReader, docImageLinkField)
 
             If Not imgLink.Equals(imgLast) And Not (imgLast.Equals("")) Then
-                nameList = New List(Of String)
-                nameList.Add(partyName)
                 namesData.Add(imgLast, nameList)
+                nameList = New List(Of String)
                 errorList = ""
             End If
+            nameList.Add(partyName)
             imgLast = imgLink
 
         End While
+        If Not imgLast.Equals("") Then namesData.Add(imgLast, nameList)
 
         Return namesData
     End Function

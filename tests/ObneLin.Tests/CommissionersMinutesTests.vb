@@ -58,12 +58,11 @@ Public Class CommissionersMinutesTests
     End Sub
 
     ''' <summary>
-    ''' loadCommisionMinutesNamesData as the code has it: when the image link changes, the first name
-    ''' of the new link is stored, alone, under the link before it; the last link gets no name; a link
+    ''' loadCommisionMinutesNamesData gathers each image link's names, rows grouped by link; a link
     ''' met again after another stops the section. Meeting names gather by link wherever they stand.
     ''' </summary>
     <Fact>
-    Public Sub NamesAreGroupedAsTheLoaderHasThem()
+    Public Sub NamesAreGroupedByImageLink()
         Using conversion = NewConversion("COMMISSIONER MM", "COMMISSONER COURT MINUTES")
             conversion.Export("Commissioner Courts_DOCS.TXT", Header, "400,MIN,19850307,0930,,,,,,1,19850001,N",
                 "401,MIN,19850307,0930,,,,,,1,19850002,N", "402,MIN,19850307,0930,,,,,,1,19850003,N")
@@ -71,9 +70,9 @@ Public Class CommissionersMinutesTests
                 "19850002,1,BROWN", "19850002,1,GREEN", "19850003,1,WHITE")
             conversion.Export("Commissioner Courts_PRPG.TXT", "DocImageLink,MeetingName", "19850001,ROADS", "19850002,BUDGET", "19850001,PARKS")
             Assert.Contains(conversion.Run("Commissioners' minutes"), Function(line) line.EndsWith("Commissioners' minutes finished"))
-            Assert.Equal({"1 1 MIN", "1 2 BROWN", "2 1 ROADS", "2 2 PARKS"}, Parties(conversion, "400"))
-            Assert.Equal({"1 1 MIN", "1 2 WHITE", "2 1 BUDGET"}, Parties(conversion, "401"))
-            Assert.Equal({"1 1 MIN"}, Parties(conversion, "402"))
+            Assert.Equal({"1 1 MIN", "1 2 SMITH", "1 3 JONES", "2 1 ROADS", "2 2 PARKS"}, Parties(conversion, "400"))
+            Assert.Equal({"1 1 MIN", "1 2 BROWN", "1 3 GREEN", "2 1 BUDGET"}, Parties(conversion, "401"))
+            Assert.Equal({"1 1 MIN", "1 2 WHITE"}, Parties(conversion, "402"))
 
             conversion.Export("Commissioner Courts_NAMS.TXT", "DocImageLink,PartyType,PartyName", "19850001,1,A", "19850002,1,B", "19850001,1,C", "19850002,1,D")
             Assert.Contains(conversion.Run("Commissioners' minutes"), Function(line) line.Contains("Commissioners' minutes stopped: An item with the same key"))
