@@ -1,20 +1,13 @@
-Imports System.Data.SqlClient
-
 Public Class BirthsAndDeathsTests
 
     Private Const DocsHeader As String = "DocNumber,DocType,RecordDate,RecordTime,InstrumentDate,Remark,Book,Volume,Page,PageLetter,NumPages,DocImageLink,ImageExists"
     Private Const Records As String = "SELECT DocID, RecordType, FirstName, MiddleName, LastName, MotherName, FatherName, BirthDate, DeathDate FROM BirthAndDeath ORDER BY DocID"
     Private Const Logs As String = "SELECT DocID, DocNumber, NewValue, Exception, ConversionSection, Type FROM ConversionLogs ORDER BY ID"
 
-    ''' <summary>A destination with both departments, one instrument, and resource_path under the run's folder.</summary>
+    ''' <summary>A destination with both departments and one instrument.</summary>
     Private Shared Function NewConversion() As Conversion
         Dim conversion As New Conversion("INSERT INTO Departments VALUES (1, 'BIRTH')", "INSERT INTO Departments VALUES (2, 'DEATH')",
                                          "INSERT INTO Instruments (InstrumentName, Code) VALUES ('CERT', 'CERT')")
-        Using con As New SqlConnection(conversion.Destination), cmd As New SqlCommand("INSERT INTO Options VALUES ('resource_path', @p)", con)
-            cmd.Parameters.AddWithValue("@p", Path.Combine(conversion.Folder, "res"))
-            con.Open()
-            cmd.ExecuteNonQuery()
-        End Using
         conversion.Form.txtSrcImages.Text = Path.Combine(conversion.Folder, "scans")
         conversion.Form.radCopy.Checked = True
         Return conversion
@@ -58,7 +51,7 @@ Public Class BirthsAndDeathsTests
             Assert.Equal({"1|1001|1", "2|1002|1"}, Lines(conversion, "SELECT DocID, DocNumber, EventType FROM EventLogs ORDER BY DocID"))
             Assert.Equal({"1|Birth|JOHN|PAUL|DOE|DOE MARY|DOE RICK|2001-03-01 00:00|", "2|Birth|||||||"}, Lines(conversion, Records))
             Assert.Equal({"1|1001-0001.tif|BIRTH\2001\Mar\05|1"}, Lines(conversion, "SELECT DocID, FileName, RelativePath, PageNumber FROM Images"))
-            Assert.True(File.Exists(Path.Combine(conversion.Folder, "res", "Images", "BIRTH", "2001", "Mar", "05", "1001-0001.tif")))
+            Assert.True(File.Exists(Path.Combine(conversion.Folder, "resources", "Images", "BIRTH", "2001", "Mar", "05", "1001-0001.tif")))
             Assert.Empty(Lines(conversion, Logs))
         End Using
     End Sub
@@ -80,7 +73,7 @@ Public Class BirthsAndDeathsTests
             Assert.Equal({"1|2001|1", "2|2002|1"}, Lines(conversion, "SELECT DocID, DocNumber, EventType FROM EventLogs ORDER BY DocID"))
             Assert.Equal({"1|Death|JAMES|LEE|ROE||||1999-07-04 00:00", "2|Death|||||||"}, Lines(conversion, Records))
             Assert.Equal({"1|2001-0001.tif|DEATH\1999\Jul\10|1"}, Lines(conversion, "SELECT DocID, FileName, RelativePath, PageNumber FROM Images"))
-            Assert.True(File.Exists(Path.Combine(conversion.Folder, "res", "Images", "DEATH", "1999", "Jul", "10", "2001-0001.tif")))
+            Assert.True(File.Exists(Path.Combine(conversion.Folder, "resources", "Images", "DEATH", "1999", "Jul", "10", "2001-0001.tif")))
             Assert.Empty(Lines(conversion, Logs))
         End Using
     End Sub

@@ -1,12 +1,11 @@
 Public Class BrandsTests
 
-    ''' <summary>A Brands department, the BRANDS custom fields, the instruments and resource_path.</summary>
+    ''' <summary>A Brands department, the BRANDS custom fields, and the instruments.</summary>
     Private Shared ReadOnly Seed() As String = {
         "INSERT INTO Departments (DepartmentID, Name) VALUES (7, 'Brands')",
         "INSERT INTO CustomFieldGroups (GroupID, Name) VALUES (3, 'BRANDS')",
         "INSERT INTO CustomFields (FieldID, GroupID, Name) VALUES (31, 3, 'ANIMAL TYPE'), (32, 3, 'LOCATION'), (33, 3, 'DESCRIPTION')",
-        "INSERT INTO Instruments (InstrumentID, InstrumentName, Code) VALUES (5, 'CATTLE', 'CATTLE'), (6, 'HORSE', 'HORSE')",
-        "INSERT INTO Options (OptionKey, OptionValue) VALUES ('resource_path', 'res')"}
+        "INSERT INTO Instruments (InstrumentID, InstrumentName, Code) VALUES (5, 'CATTLE', 'CATTLE'), (6, 'HORSE', 'HORSE')"}
 
     ''' <summary>Two brands, B1 with a return address; parties of both and of an unknown link X9; the legals given.</summary>
     Private Shared Function Brands(ByVal ParamArray legals() As String) As Conversion

@@ -2,12 +2,10 @@ Public Class CommissionersMinutesTests
 
     Private Const Header As String = "DocNumber,DocType,RecordDate,RecordTime,Remark,Book,Volume,Page,PageLetter,NumPages,DocImageLink,ImageExists"
 
-    ''' <summary>A run with the department, instrument and resource_path (the run's folder) seeded.</summary>
+    ''' <summary>A run with the department and instrument seeded.</summary>
     Friend Shared Function NewConversion(ByVal department As String, ByVal instrument As String) As Conversion
         Dim conversion As New Conversion("INSERT INTO Departments (DepartmentID, Name) VALUES (7, '" & department & "')",
-            "INSERT INTO Instruments (InstrumentName, Code) VALUES ('" & instrument & "', 'C')",
-            "INSERT INTO Options (OptionKey, OptionValue) VALUES ('resource_path', 'x')")
-        conversion.Rows("UPDATE Options SET OptionValue = '" & conversion.Folder & "'")
+            "INSERT INTO Instruments (InstrumentName, Code) VALUES ('" & instrument & "', 'C')")
         conversion.Form.txtSrcImages.Text = Path.Combine(conversion.Folder, "src")
         conversion.Form.radCopy.Checked = True
         Return conversion
@@ -53,7 +51,7 @@ Public Class CommissionersMinutesTests
             Assert.Equal({"1 1 MINUTES", "2 1 ROAD BOARD", "2 2 BUDGET"}, Parties(conversion, "100"))
             Assert.Equal({"1 1 MINUTES"}, Parties(conversion, "101"))
             Assert.Equal({"100-0001.tif", "100-0002.tif"}, conversion.Rows("SELECT FileName FROM Images ORDER BY PageNumber").Select(Function(row) CStr(row(0))))
-            Assert.Equal("p2", File.ReadAllText(Path.Combine(conversion.Folder, "Images", "COMMISSIONER MM", "1985", "Mar", "07", "100-0002.tif")))
+            Assert.Equal("p2", File.ReadAllText(Path.Combine(conversion.Folder, "resources", "Images", "COMMISSIONER MM", "1985", "Mar", "07", "100-0002.tif")))
         End Using
     End Sub
 

@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' One run as a user starts it: the SQL Server stand-in on a new database made from the program's
-''' schema and the test's seed rows, the test's export files loaded through the text driver
+''' schema, the test's seed rows and resource_path (Folder\resources), the test's export files loaded through the text driver
 ''' stand-in, and the main window's Convert with the chosen sections checked.
 ''' </summary>
 Public Class Conversion
@@ -19,7 +19,8 @@ Public Class Conversion
 
     Public Sub New(ByVal ParamArray seed() As String)
         Directory.CreateDirectory(Path.Combine(Folder, "exports"))
-        File.WriteAllLines(Path.Combine(Folder, "seed.sql"), seed.Select(Function(statement) statement & ";"))
+        File.WriteAllLines(Path.Combine(Folder, "seed.sql"), seed.Concat({"INSERT INTO Options (OptionKey, OptionValue) VALUES ('resource_path', '" &
+            Path.Combine(Folder, "resources") & "')"}).Select(Function(statement) statement & ";"))
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port

@@ -2,7 +2,6 @@ Public Class DocumentsTests
 
     Private Const Header As String = "DocNumber,DocType,RecordDate,RecordTime,InstrumentDate,Book,Volume,Page,PageLetter,NumPages,Remark,Consideration,Fee1,Fee2,Fee3,Fee4,Fee5,DocImageLink,ImageExists"
     Private Shared ReadOnly Seed As String() = {"INSERT INTO Departments (DepartmentID, Name) VALUES (4, 'Real Property')",
-        "INSERT INTO Options (OptionKey, OptionValue) VALUES ('resource_path', 'res')",
         "INSERT INTO Instruments (InstrumentID, InstrumentName, Code) VALUES (1, 'DEED', 'DEED')"}
 
     ''' <summary>Runs the Real Property documents section on the export rows, in add mode unless update is set.</summary>

@@ -8,7 +8,6 @@ Public Class ImagesTests
             File.WriteAllText(Path.Combine(folder, link & "_" & page.ToString("0000") & ".TIF"), "page " & page)
         Next
         conversion.Form.txtSrcImages.Text = Path.Combine(conversion.Folder, "images")
-        conversion.Rows("INSERT INTO Options VALUES ('resource_path', '" & Path.Combine(conversion.Folder, "resources") & "')")
         Return folder
     End Function
 

@@ -13,7 +13,6 @@ Public Class MarriageLicensesTests
     <Fact>
     Public Sub ALicenseRowBecomesADocumentALicenseAndItsTwoParties()
         Using conversion As New Conversion(seed)
-            conversion.Rows("INSERT INTO Options (OptionKey, OptionValue) VALUES ('resource_path', '" & conversion.Folder & "')")
             Dim scans = Path.Combine(conversion.Folder, "scans", "Marriages", "1999")
             Directory.CreateDirectory(scans)
             File.WriteAllText(Path.Combine(scans, "19990001_0001.TIF"), "page")
@@ -28,7 +27,7 @@ Public Class MarriageLicensesTests
             Assert.Equal({"1|7|1999-12|1999-03-15 14:30|1999-03-20 00:00|REMARK" & vbCrLf & "SEE FILE|3|12|45|1|12.50|J SMITH|1 MAIN ST|BOISE|Utah|83702"},
                          Values(conversion.Rows("SELECT DocID, DepartmentID, DocNumber, RecordDateTime, DocumentDate, Notes, Book, Volume, Page, Pages, FilingFee, ReturnTo, ReturnAdd1, ReturnCity, ReturnState, ReturnZip FROM Documents")))
             Assert.Equal({"1|19990001|Marriage|1|1|1999-12|1"}, Values(conversion.Rows("SELECT k.DocID, k.DocumentID, k.Department, i.InstrumentId, e.EventType, e.DocNumber, (SELECT COUNT(*) FROM Images WHERE DocID = 1) FROM ConversionKeys k, DocumentInstruments i, EventLogs e")))
-            Assert.True(File.Exists(Path.Combine(conversion.Folder, "Images", "Marriage", "1999", "Mar", "15", "1999-12-0001.tif")))
+            Assert.True(File.Exists(Path.Combine(conversion.Folder, "resources", "Images", "Marriage", "1999", "Mar", "15", "1999-12-0001.tif")))
             Assert.Equal({"1|1999-12|1999-03-15 14:30|1999-03-15 14:30|1999-03-20 00:00|1 MAIN ST|BOISE|2|83702|1"},
                          Values(conversion.Rows("SELECT ID, LicenseNumber, RecordedDate, ApplicationDate, MarriageDate, MailToStreet, MailToCity, MailToState, MailToZip, RecordedDocID FROM MarriageLicenses")))
             Assert.Equal({"1|SMITH JOHN|1", "1|JONES MARY|2"}, Values(conversion.Rows("SELECT DocumentID, PartyName, PartyType FROM Parties ORDER BY ID")))

@@ -39,7 +39,7 @@ Public Class MilitaryTests
             Assert.Equal({"1 1 DOE JOHN", "2 1 US ARMY", "2 2 PFC", "2 3 PURPLE HEART"}, CommissionersMinutesTests.Parties(conversion, "200"))
             Assert.Empty(CommissionersMinutesTests.Parties(conversion, "201"))
             Assert.Equal("200-0001.tif", conversion.Rows("SELECT FileName FROM Images")(0)(0))
-            Assert.Equal("p1", File.ReadAllText(Path.Combine(conversion.Folder, "Images", "Military Discharge", "1946", "Jan", "15", "200-0001.tif")))
+            Assert.Equal("p1", File.ReadAllText(Path.Combine(conversion.Folder, "resources", "Images", "Military Discharge", "1946", "Jan", "15", "200-0001.tif")))
         End Using
     End Sub
 
