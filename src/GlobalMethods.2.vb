@@ -5,27 +5,32 @@
 Partial Module GlobalMethods
 
     ''' <summary>
-    ''' Runs the query, whose parameters are named @p0, @p1… in the order of values, and returns
-    ''' its first value, or Nothing when there is no row or the value is NULL.
+    ''' A command for the statement, whose parameters are named @p0, @p1… in the order of values.
+    ''' </summary>
+    Private Function DestCommand(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal values() As Object) As SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand(sql, con)
+        For i As Integer = 0 To values.Length - 1
+            cmd.Parameters.AddWithValue("@p" & i, ConversionStorage.DBUtil.ToDbValue(values(i)))
+        Next
+        Return cmd
+    End Function
+
+    ''' <summary>
+    ''' Runs the query and returns its first value, or Nothing when there is no row or the value is
+    ''' NULL.
     ''' </summary>
     Private Function DestScalar(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using cmd As New SqlClient.SqlCommand(sql, con)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, ConversionStorage.DBUtil.ToDbValue(values(i)))
-            Next
+        Using cmd As SqlClient.SqlCommand = DestCommand(con, sql, values)
             Dim result As Object = cmd.ExecuteScalar()
             Return If(IsDBNull(result), Nothing, result)
         End Using
     End Function
 
     ''' <summary>
-    ''' Runs the statement, with parameters named as for DestScalar.
+    ''' Runs the statement.
     ''' </summary>
     Private Sub DestNonQuery(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray values() As Object)
-        Using cmd As New SqlClient.SqlCommand(sql, con)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, ConversionStorage.DBUtil.ToDbValue(values(i)))
-            Next
+        Using cmd As SqlClient.SqlCommand = DestCommand(con, sql, values)
             cmd.ExecuteNonQuery()
         End Using
     End Sub
