@@ -27,6 +27,14 @@ Partial Module GlobalMethods
     End Function
 
     ''' <summary>
+    ''' Runs the query and returns its first value as a whole number, 0 when there is no row or the
+    ''' value is NULL.
+    ''' </summary>
+    Private Function DestInteger(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray values() As Object) As Integer
+        Return CInt(Val(DestScalar(con, sql, values) & ""))
+    End Function
+
+    ''' <summary>
     ''' Runs the statement.
     ''' </summary>
     Private Sub DestNonQuery(ByVal con As SqlClient.SqlConnection, ByVal sql As String, ByVal ParamArray values() As Object)
@@ -40,17 +48,17 @@ Partial Module GlobalMethods
     ''' the DataController on its own connection. 0 when there is none.
     ''' </summary>
     Public Function GetNewRecordID(ByVal con As SqlClient.SqlConnection, ByVal tableName As String) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT IDENT_CURRENT('" & tableName & "')") & ""))
+        Return DestInteger(con, "SELECT IDENT_CURRENT('" & tableName & "')")
     End Function
 
     ''' <summary>The department's ID by its name, 0 when unknown.</summary>
     Public Function GetDepartmentID(ByVal con As SqlClient.SqlConnection, ByVal departmentName As String) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT DepartmentID FROM Departments WHERE Name = @p0", departmentName) & ""))
+        Return DestInteger(con, "SELECT DepartmentID FROM Departments WHERE Name = @p0", departmentName)
     End Function
 
     ''' <summary>The DocID stored with the source image link in ConversionKeys, 0 when none.</summary>
     Public Function GetKeyId(ByVal con As SqlClient.SqlConnection, ByVal imageLink As String) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT DocID FROM ConversionKeys WHERE DocumentID = @p0", imageLink) & ""))
+        Return DestInteger(con, "SELECT DocID FROM ConversionKeys WHERE DocumentID = @p0", imageLink)
     End Function
 
     ''' <summary>The document's number, "" when there is no such document.</summary>
@@ -60,27 +68,27 @@ Partial Module GlobalMethods
 
     ''' <summary>The document's DepartmentID, 0 when there is no such document.</summary>
     Public Function GetDocDepartment(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT DepartmentID FROM Documents WHERE DocID = @p0", docID) & ""))
+        Return DestInteger(con, "SELECT DepartmentID FROM Documents WHERE DocID = @p0", docID)
     End Function
 
     ''' <summary>The DocID of that number in that department, 0 when the number is free.</summary>
     Public Function GetDocID(ByVal con As SqlClient.SqlConnection, ByVal docNumber As String, ByVal departmentID As Integer) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT DocID FROM Documents WHERE DocNumber = @p0 AND DepartmentID = @p1", docNumber, departmentID) & ""))
+        Return DestInteger(con, "SELECT DocID FROM Documents WHERE DocNumber = @p0 AND DepartmentID = @p1", docNumber, departmentID)
     End Function
 
     ''' <summary>The instrument's ID by its name, 0 when unknown.</summary>
     Public Function GetInstID(ByVal con As SqlClient.SqlConnection, ByVal instrumentName As String) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT InstrumentID FROM Instruments WHERE InstrumentName = @p0", instrumentName) & ""))
+        Return DestInteger(con, "SELECT InstrumentID FROM Instruments WHERE InstrumentName = @p0", instrumentName)
     End Function
 
     ''' <summary>The ID of the document's DocumentInstruments row (not the InstrumentID), 0 when none.</summary>
     Public Function GetDocInstrumentID(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT DocInstrumentID FROM DocumentInstruments WHERE DocID = @p0", docID) & ""))
+        Return DestInteger(con, "SELECT DocInstrumentID FROM DocumentInstruments WHERE DocID = @p0", docID)
     End Function
 
     ''' <summary>The number of receipts stored.</summary>
     Public Function GetReceiptCount(ByVal con As SqlClient.SqlConnection) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT COUNT(*) FROM Receipts") & ""))
+        Return DestInteger(con, "SELECT COUNT(*) FROM Receipts")
     End Function
 
     ''' <summary>
@@ -88,17 +96,17 @@ Partial Module GlobalMethods
     ''' type as a number or as numeric text (GrantorPartyType).
     ''' </summary>
     Public Function GetPartySort(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer, ByVal partyType As Integer) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT COALESCE(MAX(SortOrder), 0) FROM Parties WHERE DocumentID = @p0 AND PartyType = @p1", docID, partyType) & ""))
+        Return DestInteger(con, "SELECT COALESCE(MAX(SortOrder), 0) FROM Parties WHERE DocumentID = @p0 AND PartyType = @p1", docID, partyType)
     End Function
 
     ''' <summary>The highest LegalSort of the document's legals, 0 when none.</summary>
     Public Function getLegalSort(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT COALESCE(MAX(LegalSort), 0) FROM Legals WHERE DocID = @p0", docID) & ""))
+        Return DestInteger(con, "SELECT COALESCE(MAX(LegalSort), 0) FROM Legals WHERE DocID = @p0", docID)
     End Function
 
     ''' <summary>The state's ID by its name, 0 when unknown.</summary>
     Public Function GetStateID(ByVal con As SqlClient.SqlConnection, ByVal stateName As String) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT StateID FROM States WHERE Name = @p0", stateName) & ""))
+        Return DestInteger(con, "SELECT StateID FROM States WHERE Name = @p0", stateName)
     End Function
 
     ''' <summary>The department's name, "" when unknown.</summary>
@@ -118,7 +126,7 @@ Partial Module GlobalMethods
 
     ''' <summary>The number of images stored for the document.</summary>
     Public Function GetDocPages(ByVal con As SqlClient.SqlConnection, ByVal docID As Integer) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT COUNT(*) FROM Images WHERE DocID = @p0", docID) & ""))
+        Return DestInteger(con, "SELECT COUNT(*) FROM Images WHERE DocID = @p0", docID)
     End Function
 
     ''' <summary>Sets the document's page count.</summary>
@@ -128,22 +136,22 @@ Partial Module GlobalMethods
 
     ''' <summary>The custom field group's ID by its name, 0 when unknown.</summary>
     Public Function GetCustomeFieldGroupID(ByVal con As SqlClient.SqlConnection, ByVal groupName As String) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT GroupID FROM CustomFieldGroups WHERE Name = @p0", groupName) & ""))
+        Return DestInteger(con, "SELECT GroupID FROM CustomFieldGroups WHERE Name = @p0", groupName)
     End Function
 
     ''' <summary>The ID of the group's custom field of that name, 0 when unknown.</summary>
     Public Function GetCustomFieldID(ByVal con As SqlClient.SqlConnection, ByVal groupID As Integer, ByVal fieldName As String) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT FieldID FROM CustomFields WHERE GroupID = @p0 AND Name = @p1", groupID, fieldName) & ""))
+        Return DestInteger(con, "SELECT FieldID FROM CustomFields WHERE GroupID = @p0 AND Name = @p1", groupID, fieldName)
     End Function
 
     ''' <summary>The ID of the Book Vault folder of that name under the parent (0 = root), 0 when missing.</summary>
     Public Function GetBookVaultFolderID(ByVal con As SqlClient.SqlConnection, ByVal name As String, Optional ByVal parentID As Integer = 0) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT ID FROM BookVault WHERE Name = @p0 AND ParentID = @p1", name, parentID) & ""))
+        Return DestInteger(con, "SELECT ID FROM BookVault WHERE Name = @p0 AND ParentID = @p1", name, parentID)
     End Function
 
     ''' <summary>The ID of the Historical Index folder of that name under the parent (0 = root), 0 when missing.</summary>
     Public Function GetHistoricalFolderID(ByVal con As SqlClient.SqlConnection, ByVal name As String, Optional ByVal parentID As Integer = 0) As Integer
-        Return CInt(Val(DestScalar(con, "SELECT ID FROM HistoricalIndexListings WHERE Name = @p0 AND ParentID = @p1", name, parentID) & ""))
+        Return DestInteger(con, "SELECT ID FROM HistoricalIndexListings WHERE Name = @p0 AND ParentID = @p1", name, parentID)
     End Function
 
     ''' <summary>Writes an EventLogs row for the document (callers pass EventType.Recorded = 1 and 0).</summary>
