@@ -451,7 +451,7 @@ Partial Module modMain
                 birthOrDeathValidator.setDeathDate(documentDate, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, generalLog)
             End If
             documentValidator.setInstrumentName(conDest, GetDataField(odbcDataReader, "DocType"), True, logs, generalLog)
-            documentValidator.setNotes(GetDataField(odbcDataReader, ""), logs, generalLog)
+            documentValidator.setNotes(GetDataField(odbcDataReader, docNotesField), logs, generalLog)
             If docNoteList IsNot Nothing AndAlso docNoteList.Count > 0 Then
                 For Each notes In docNoteList
                     documentValidator.setNotes(notes, logs, generalLog)

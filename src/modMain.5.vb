@@ -93,7 +93,7 @@ Partial Module modMain
             ' Date and time are joined with a space to match DATE_TIME_FORMAT "yyyyMMdd HHmm",
             ' e.g. "20010315" and "0930" give "20010315 0930".
             validator.setRecordingDateTime(ParseDateTime(recordingDate & " " & recordingTime, DATE_TIME_FORMAT,
-                                           "RecordingDateTime""DeathDate", True, Nothing,
+                                           "RecordingDateTime", True, Nothing,
                                            logs, currentLog), DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, currentLog)
             Dim DocumentDate As String = GetDataField(odbcDataReader, documentDateField)
             ' A document date beginning with "00000000" means no date, so setDocumentDate is

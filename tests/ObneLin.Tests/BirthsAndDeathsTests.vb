@@ -59,14 +59,14 @@ Public Class BirthsAndDeathsTests
     <Fact>
     Public Sub DeathRowsBecomeDocumentsAndDeathRecordsWithTheirImages()
         Using conversion = NewConversion()
-            conversion.Export("Deaths Index_DOCS.TXT", DocsHeader, "2001,CERT,19990710,1400,19990704,,00002,00000,00005,,1,19990001,Y",
+            conversion.Export("Deaths Index_DOCS.TXT", DocsHeader, "2001,CERT,19990710,1400,19990704,Obituary,00002,00000,00005,,1,19990001,Y",
                               "2002,CERT,19990711,0800,00000000,,,00000,00000,,1,19990002,N")
             conversion.Export("Deaths Index_RMKS.TXT", "DocImageLink,Remark", "19990001,Obit")
             conversion.Export("Deaths Index_NAMS.TXT", "DocImageLink,PartyType,PartyName", "19990001,D,ROE JAMES LEE", "19990001,I,ROE JIM")
             Scan(conversion, "Deaths Index", "19990001")
             Assert.Contains(conversion.Run("Deaths"), Function(line) line.EndsWith("Deaths finished"))
 
-            Assert.Equal({"1|2|2001|1999-07-10 14:00|1999-07-04 00:00|Obit" & vbCrLf & "AKA: ROE JIM||2|5|1", "2|2|2002|1999-07-11 08:00||||||1"},
+            Assert.Equal({"1|2|2001|1999-07-10 14:00|1999-07-04 00:00|Obituary" & vbCrLf & "Obit" & vbCrLf & "AKA: ROE JIM||2|5|1", "2|2|2002|1999-07-11 08:00||||||1"},
                          Lines(conversion, "SELECT DocID, DepartmentID, DocNumber, RecordDateTime, DocumentDate, Notes, Book, Volume, Page, Pages FROM Documents ORDER BY DocID"))
             Assert.Equal({"19990001|1|Death", "19990002|2|Death"}, Lines(conversion, "SELECT DocumentID, DocID, Department FROM ConversionKeys ORDER BY ID"))
             Assert.Equal({"1|1", "2|1"}, Lines(conversion, "SELECT DocID, InstrumentId FROM DocumentInstruments ORDER BY DocID"))
