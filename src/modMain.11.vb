@@ -195,13 +195,13 @@ Partial Module modMain
     End Sub
 
     ''' <summary>
-    ''' Adds one party of the given type to document iDocId; a Nothing name adds nothing. The sort
-    ''' order is one past the value GetPartySort returns, so each new party is placed after the
-    ''' others of its type. Nothing is stored when the validator returns Nothing.
+    ''' Adds one party of the given type to document iDocId; a Nothing name or an iDocId of 0 adds
+    ''' nothing. The sort order is one past the value GetPartySort returns, so each new party is
+    ''' placed after the others of its type. Nothing is stored when the validator returns Nothing.
     ''' </summary>
     Public Sub processCommMinutesName(conDest As SqlClient.SqlConnection, iDocId As Integer, name As String, partyType As String, logTemplate As Domain.ConversionLog, logs As List(Of ConversionLog))
 
-        If Not name Is Nothing Then
+        If Not name Is Nothing AndAlso iDocId > 0 Then
             Dim PartyValidator As New PartiesValidator()
             PartyValidator.setPartyName(name, True, logs, logTemplate)
             Dim partySortNumber As Integer = GlobalMethods.GetPartySort(conDest, iDocId, partyType)
@@ -499,7 +499,7 @@ Partial Module modMain
                         End If
                     End If
 
-                    If docNoteList IsNot Nothing AndAlso docNoteList.Count > 0 Then
+                    If documentID > 0 AndAlso docNoteList IsNot Nothing AndAlso docNoteList.Count > 0 Then
                         For Each noteList In docNoteList
 
                             'NOTES NAME AS A GRANTEE

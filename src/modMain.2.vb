@@ -100,7 +100,7 @@ Partial Module modMain
             debit = GetDataField(dr, "DebitCustomer")
             logEntry = New ConversionLog With {.ConversionSection = ConversionSections.Customers.ToString}
             debit = Cleaner.cleanText(debit, logs, logEntry)
-            validator.setDebit(False)
+            validator.setDebit(CBool(debit))
 
             customerCode = GetDataField(dr, "CustomerCode")
             logEntry = New ConversionLog With {.ConversionSection = ConversionSections.Customers.ToString}

@@ -217,9 +217,11 @@ Partial Module modMain
                 logs.Clear()
             End If
         Catch ex As Exception
-            ' The exception is logged with DocID 0. Entries already added to logs are neither
-            ' stored nor cleared here, so they stay in the list until the next record flushes it.
+            ' The exception is logged with DocID 0. Entries already added to logs are stored as
+            ' they are and cleared, so the next record starts with an empty list.
             WriteConversionLog(0, currentLog.DocNumber, instrumentName, instType, ex.Message, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "Exception occurred creating document record", ConversionSections.Documents.ToString(), EventType.Exception.ToString())
+            DataController.ConversionLogProvider.StoreConversionLogs(logs)
+            logs.Clear()
         End Try
 
     End Sub

@@ -146,13 +146,19 @@ Partial Module modMain
                 logs.Clear()
             End If
         Catch ex As Exception
-            ' Exceptions are written directly here rather than added to the shared list.
+            ' Exceptions are written directly here rather than added to the shared list. Entries
+            ' this row already added are stored with its docID, so the next row starts empty.
             GlobalMethods.WriteConversionLog(docID, log.DocNumber,
                                              "Mailback Updates",
                                              "", ex.Message,
                                              If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "Exception occurred updating document record",
                                              ConversionSections.Documents.ToString(),
                                              EventType.Exception.ToString)
+            For Each l In logs
+                l.DocID = docID
+            Next
+            DataController.ConversionLogProvider.StoreConversionLogs(logs)
+            logs.Clear()
 
         End Try
     End Sub
@@ -228,6 +234,7 @@ Partial Module modMain
         End While
         odbcDataReader.Close()
         odbcSrcCmd.Dispose()
+        odbcCountCmd.Dispose()
         sqlDestCmd.Dispose()
     End Sub
 
@@ -464,6 +471,7 @@ Partial Module modMain
         End While
         odbcDataReader.Close()
         odbcSrcCmd.Dispose()
+        odbcCountCmd.Dispose()
         sqlDestCmd.Dispose()
     End Sub
 

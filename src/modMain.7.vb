@@ -180,6 +180,8 @@ Partial Module modMain
             sStatus.UpdateStatus("Loading " & dataType, False)
         End While
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return addressData
     End Function
 
@@ -234,6 +236,8 @@ Partial Module modMain
 
         End While
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return notesData
     End Function
 
@@ -323,6 +327,8 @@ Partial Module modMain
             namesData.Add(imgLast, nameDict)
         End If
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return namesData
     End Function
 
@@ -410,7 +416,7 @@ Partial Module modMain
                     fatherNames = partyName
                 Else
                     If (motherNames.Equals("")) Then
-                        motherNames = fatherNames
+                        motherNames = partyName
                     Else
                         fatherNames = partyName
                     End If
@@ -437,6 +443,8 @@ Partial Module modMain
             namesData.Add(imgLast, decNameDict)
         End If
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return namesData
     End Function
 
@@ -524,6 +532,8 @@ Partial Module modMain
         If Not (errMsg.Equals("")) Then decNameDict.Add(errorMessageField, errMsg)
         namesData.Add(imgLast, decNameDict)
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return namesData
     End Function
 
@@ -657,6 +667,8 @@ Partial Module modMain
             namesData.Add(imgLast, militaryNameDict)
         End If
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return namesData
     End Function
 
@@ -707,6 +719,8 @@ Partial Module modMain
         End While
         If Not imgLast.Equals("") Then namesData.Add(imgLast, nameList)
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return namesData
     End Function
 
@@ -757,6 +771,8 @@ Partial Module modMain
 
         End While
 
+        odbcReader.Close()
+        odbcCmd.Dispose()
         Return notesData
     End Function
 

@@ -94,6 +94,8 @@ Partial Module modMain
         dictionaryHolderTemp.Add(sGrantorNameField, grantorList)
         dictionaryHolderTemp.Add(sGranteeNameField, granteeList)
         namesLookup.Add(beforeImageLink, dictionaryHolderTemp)
+        odbcDataReader.Close()
+        commandSrc.Dispose()
         Return namesLookup
     End Function
 
@@ -385,6 +387,7 @@ Partial Module modMain
                             ' Images are processed only after the document insert, whose
                             ' conversion key links the image link to the new document ID.
                             ProcessImages(odbcDataReader, conDest, commandDest, imageSourcePath, destinationPath, imageCopyMoveType, logs)
+                            commandDest.Dispose()
                         End If
 
                     End If

@@ -263,11 +263,12 @@ Partial Module modMain
                 readCount = readCount + 1
                 Debug.WriteLine(" read count " & readCount & " of " & selectCount)
                 ' The returned ID is passed on as the parents' party ID. When storing the party
-                ' fails it is 0, and the parents are still processed with 0.
+                ' fails it is 0, and no parents are stored.
                 howManyMarriages = ProcessMarriageParties(dr, conDest, readCount, selectCount, logs, licenseId, MarriagePartiesValidator.Type.Bride)
-                ProcessMarriagePartiesParents(dr, conDest, readCount, selectCount, logs, howManyMarriages)
+                If howManyMarriages > 0 Then ProcessMarriagePartiesParents(dr, conDest, readCount, selectCount, logs, howManyMarriages)
 
             Loop
+            dr.Close()
 
             'SELECT * From parties
             cmd.CommandText = "SELECT *" & " FROM " & " WHERE LicenseNumber = ?"
@@ -285,7 +286,7 @@ Partial Module modMain
                 readCount = readCount + 1
                 Debug.WriteLine(" read count " & readCount & " of " & selectCount)
                 howManyGrooms = ProcessMarriageParties(dr, conDest, readCount, selectCount, logs, licenseId, MarriagePartiesValidator.Type.Groom)
-                ProcessMarriagePartiesParents(dr, conDest, readCount, selectCount, logs, howManyGrooms)
+                If howManyGrooms > 0 Then ProcessMarriagePartiesParents(dr, conDest, readCount, selectCount, logs, howManyGrooms)
             Loop
 
             dr.Close()

@@ -82,22 +82,24 @@ Public Class BirthsAndDeathsTests
     Public Sub BirthNamesAreGroupedByImageLinkSplitAndTheirIssuesLogged()
         Using conversion = NewConversion()
             conversion.Export("Births Index_DOCS.TXT", "DocNumber,RecordDate,InstrumentDate,DocImageLink",
-                              "3001,20020101,00000000,20020001", "3002,20020101,00000000,20020002", "3003,20020101,00000000,20020003", "3004,20020101,00000000,20020004")
+                              "3001,20020101,00000000,20020001", "3002,20020101,00000000,20020002", "3003,20020101,00000000,20020003", "3004,20020101,00000000,20020004", "3005,20020101,00000000,20020005")
             conversion.Export("Births Index_MBKS.TXT", "DocImageLink,ReturnName")
             conversion.Export("Births Index_RMKS.TXT", "DocImageLink,Remark")
             conversion.Export("Births Index_NAMS.TXT", "DocImageLink,PartyType,PartyName",
                               "20020001,D,SMITH JOHN PAUL JR", "20020001,I,SMITH ANN",
                               "20020002,D,BROWN ANN", "20020002,D,BROWN ANNE", "20020002,F,BROWN BOB",
                               "20020003,I,GRAY MAE", "20020003,I,GRAY MAY",
+                              "20020005,D,LANE SAM", "20020005,F,LANE DAD", "20020005,F,LANE POP",
                               "20020004,F,LONE DAD")
             Assert.Contains(conversion.Run("Births"), Function(line) line.EndsWith("Births finished"))
 
             ' A last link without a child name is dropped: its document keeps no names.
             Assert.Equal({"1|Birth|JOHN|PAUL JR|SMITH|SMITH ANN|||", "2|Birth|ANN||BROWN|BROWN ANNE|BROWN BOB||",
-                          "3|Birth||||GRAY MAE|GRAY MAY||", "4|Birth|||||||"}, Lines(conversion, Records))
+                          "3|Birth||||GRAY MAE|GRAY MAY||", "4|Birth|||||||", "5|Birth|SAM||LANE|LANE POP|LANE DAD||"}, Lines(conversion, Records))
             Assert.Equal({"1|3001|SMITH JOHN PAUL JR|Child Name with more than 4 parts|Birth|Too_Many_Names",
                           "2|3002|BROWN ANN|Multiple Child Names|Birth|Invalid_Entry",
-                          "3|3003||Multiple Mother Names|Birth|Invalid_Entry"}, Lines(conversion, Logs))
+                          "3|3003||Multiple Mother Names|Birth|Invalid_Entry",
+                          "5|3005|LANE SAM|Multiple Father Names|Birth|Invalid_Entry"}, Lines(conversion, Logs))
         End Using
     End Sub
 
