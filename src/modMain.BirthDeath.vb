@@ -81,8 +81,6 @@ Partial Module modMain
             documentNumber = FixDocumentNumbers(documentNumber)
             generalLog.DocNumber = documentNumber
             documentValidator.setDocNumber(documentNumber)
-            generalLog.DocNumber = documentNumber
-            documentValidator.setDocNumber(documentNumber)
 
             dateString = GetDataField(odbcDataReader, recordDateField)
             timeString = GetDataField(odbcDataReader, recordTimeField)
@@ -189,9 +187,9 @@ Partial Module modMain
             If Not IsNothing(docNames) Then
                 Try
                     Dim childName As String
-                    Dim firstName As String
+                    Dim lastName As String
+                    Dim firstName As String = ""
                     Dim middleName As String = ""
-                    Dim lastName As String = ""
 
                     ' The first space-separated part becomes the last name, the second the first
                     ' name and the rest the middle name. For example, "SMITH JOHN PAUL" gives last
@@ -199,27 +197,27 @@ Partial Module modMain
                     ' double space yields an empty part.
                     childName = docNames(birthChildName)
 
-                    firstName = childName
+                    lastName = childName
+                    If lastName.Contains(" ") Then
+                        firstName = lastName.Substring(lastName.IndexOf(" ") + 1)
+                        lastName = lastName.Substring(0, lastName.IndexOf(" "))
+                    End If
                     If firstName.Contains(" ") Then
                         middleName = firstName.Substring(firstName.IndexOf(" ") + 1)
                         firstName = firstName.Substring(0, firstName.IndexOf(" "))
                     End If
-                    If middleName.Contains(" ") Then
-                        lastName = middleName.Substring(middleName.IndexOf(" ") + 1)
-                        middleName = middleName.Substring(0, middleName.IndexOf(" "))
-                    End If
 
                     ' This fires when the name has four or more parts. For example, "SMITH JOHN
                     ' PAUL JR" keeps "PAUL JR" as the middle name and adds a Too_Many_Names entry.
-                    If lastName.Contains(" ") Then
+                    If middleName.Contains(" ") Then
                         Dim log As New ConversionLog With {.DocID = docId, .DocNumber = documentNumber, .OriginalValue = String.Empty,
                                     .NewValue = childName, .Exception = "Child Name with more than 4 parts", .InnerException = String.Empty, .Comment = "Child Name Issue", .ConversionSection = ConversionSections.Birth.ToString(), .Type = EventType.Too_Many_Names.ToString()}
                         logs.Add(log)
                     End If
 
-                    birthOrDeathValidator.setFirstName(middleName, True, logs, generalLog)
-                    birthOrDeathValidator.setMiddleName(lastName, True, logs, generalLog)
-                    birthOrDeathValidator.setLastName(firstName, True, logs, generalLog)
+                    birthOrDeathValidator.setFirstName(firstName, True, logs, generalLog)
+                    birthOrDeathValidator.setMiddleName(middleName, True, logs, generalLog)
+                    birthOrDeathValidator.setLastName(lastName, True, logs, generalLog)
                     ' The dictionary indexer throws when the Mother or Father key is absent, and
                     ' the Nothing check only covers a null value. A missing Mother key therefore
                     ' jumps to the catch, and the father name is never set.
@@ -526,13 +524,13 @@ Partial Module modMain
                 ' second to first name, remainder to middle name. A missing Deceased key throws
                 ' here and goes to the outer catch, so the BirthAndDeath record is not stored.
                 Dim deceasedName = docNames(deathDeceasedName)
-                Dim partialName As String = deceasedName
+                Dim lastName As String = deceasedName
                 Dim firstName As String = ""
                 Dim middleName As String = ""
 
-                If partialName.Contains(" ") Then
-                    firstName = partialName.Substring(partialName.IndexOf(" ") + 1)
-                    partialName = partialName.Substring(0, partialName.IndexOf(" "))
+                If lastName.Contains(" ") Then
+                    firstName = lastName.Substring(lastName.IndexOf(" ") + 1)
+                    lastName = lastName.Substring(0, lastName.IndexOf(" "))
                 End If
                 If firstName.Contains(" ") Then
                     middleName = firstName.Substring(firstName.IndexOf(" ") + 1)
@@ -547,7 +545,7 @@ Partial Module modMain
                     logs.Add(log)
                 End If
 
-                birthOrDeathValidator.setLastName(partialName, True, logs, generalLog)
+                birthOrDeathValidator.setLastName(lastName, True, logs, generalLog)
                 birthOrDeathValidator.setFirstName(firstName, True, logs, generalLog)
                 birthOrDeathValidator.setMiddleName(middleName, True, logs, generalLog)
 

@@ -1,8 +1,8 @@
 Imports System.Data.Odbc
-Imports ObneLin.ConversionStorage
-Imports ObneLin.ConversionStorage.Domain
-Imports ObneLin.ConversionStorage.DataController
-Imports ObneLin.ConversionReview
+Imports ConversionStorage
+Imports ConversionStorage.Domain
+Imports ConversionStorage.DataController
+Imports ConversionReview
 Imports System.Data.SqlClient
 
 Partial Module modMain

@@ -37,8 +37,7 @@ Partial Module modMain
         Dim imagesPath As String = frmMain.txtSrcImages.Text & String.Empty
         ' A trailing backslash is added only when the path is non-empty and lacks one, so
         ' "C:\Scan" becomes "C:\Scan\Brands", while an empty path gives the relative "Brands".
-        Dim addPath As Integer = If(String.IsNullOrEmpty(imagesPath) OrElse imagesPath.EndsWith("\"), 0, 1)
-        If addPath <> 0 Then imagesPath += "\"
+        If Not (String.IsNullOrEmpty(imagesPath) OrElse imagesPath.EndsWith("\")) Then imagesPath += "\"
         imageSourcePath = imagesPath & brandsSourceImageFolder
 
         '** Determine the Image Processing type
@@ -117,15 +116,8 @@ Partial Module modMain
              .DocNumber = "Unknown",
              .ConversionSection = GlobalMethods.ConversionSections.Brands.ToString
             }
-#Region "OLD CODE"
-        Dim cmdGeneric As New Odbc.OdbcCommand
-        Dim cmdDest As New SqlCommand
-        cmdGeneric.Connection = conSrc
-        cmdDest.Connection = conDest
-
         Dim docID As Integer = 0
 
-#End Region
         Try
 #Region "Get Department ID"
 
@@ -150,14 +142,12 @@ Partial Module modMain
 #End Region
 
 #Region "Validate Recording Date and Time"
-            userLog.DocNumber = DocumentNumber
-            validator.setDocNumber(DocumentNumber)
 
             Dim strRecDate As String = GetDataField(odbcDataReader, recordDateField)
             Dim strRecTime As String = GetDataField(odbcDataReader, recordTimeField)
             ' The date and time are joined with one space to match DATE_TIME_FORMAT; an
             ' 8-character date plus a 4-character time gives 13 characters.
-            Dim recordDate As DateTime = (ParseDateTime(strRecDate + " " + strRecTime, DATE_TIME_FORMAT, "RecordingDateTime", True, Nothing, logs, userLog))
+            Dim recordDate As DateTime = ParseDateTime(strRecDate + " " + strRecTime, DATE_TIME_FORMAT, "RecordingDateTime", True, Nothing, logs, userLog)
             validator.setRecordingDateTime(recordDate, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, userLog)
 
 #End Region
@@ -168,7 +158,7 @@ Partial Module modMain
             ' A date starting with "00000000" marks a missing date, so the document date is left
             ' unset instead of being parsed.
             If Not IsNothing(strDocDate) And Not strDocDate.StartsWith("00000000") Then
-                Dim documentDate As DateTime = (ParseDateTime(strDocDate, DATE_FORMAT, "DocumentDate", True, Nothing, logs, userLog))
+                Dim documentDate As DateTime = ParseDateTime(strDocDate, DATE_FORMAT, "DocumentDate", True, Nothing, logs, userLog)
                 validator.setDocumentDate(documentDate, True, logs, userLog)
 
             End If

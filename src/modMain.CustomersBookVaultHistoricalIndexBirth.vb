@@ -19,7 +19,7 @@ Partial Module modMain
         Dim add1 As String
         Dim add2 As String
         Dim city As String
-        Dim status1 As String
+        Dim state As String
         Dim credit As String
         Dim debit As String
         Dim zip As String
@@ -60,10 +60,10 @@ Partial Module modMain
             city = Cleaner.cleanText(city, logs, logEntry)
             validator.setCity(city)
 
-            status1 = GetDataField(dr, returnStateField)
+            state = GetDataField(dr, returnStateField)
             logEntry = New ConversionLog With {.ConversionSection = ConversionSections.Customers.ToString}
-            status1 = Cleaner.cleanText(status1, logs, logEntry)
-            validator.setState(status1)
+            state = Cleaner.cleanText(state, logs, logEntry)
+            validator.setState(state)
 
             zip = GetDataField(dr, returnZipField)
             logEntry = New ConversionLog With {.ConversionSection = ConversionSections.Customers.ToString}
@@ -185,7 +185,6 @@ Partial Module modMain
         Dim rowCount, currentRow As Integer
         Dim logs As New List(Of ConversionLog)
         Dim count As Integer = 0
-        Dim thisFile As Integer = 0
 
         cmdSrc.Connection = conSrc
         cmdDest.Connection = conDest
@@ -442,7 +441,6 @@ Partial Module modMain
         Dim rowCount, currentRow As Integer
         Dim logs As New List(Of ConversionLog)
         Dim count As Integer = 0
-        Dim thisFile As Integer = 0
 
         cmdSrc.Connection = conSrc
         cmdDest.Connection = conDest

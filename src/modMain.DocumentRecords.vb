@@ -22,21 +22,20 @@ Partial Module modMain
         Dim instrumentName As String = String.Empty
         Dim instType As String = String.Empty
         Dim instID As Integer = 0
-        Dim results As String = String.Empty
+        Dim conversionMode As String = String.Empty
         If frmMain.radAddDocs.Checked Then
-            results = "Add Records"
+            conversionMode = "Add Records"
         Else
-            results = "Update Records"
+            conversionMode = "Update Records"
         End If
         Try
             Dim docNumber As String
-            docNumber = "Unknown"
             docNumber = GetDataField(odbcDataReader, "DocNumber")
             docNumber = FixDocumentNumbers(docNumber)
             currentLog.DocNumber = docNumber
             Dim departmentID As Integer = 4
             Dim nDocID As Integer = GetDocID(sqlDestConnection, docNumber, departmentID)
-            If nDocID > 0 And results = "Add Records" Then
+            If nDocID > 0 And conversionMode = "Add Records" Then
                 Dim workingDocNum As String = docNumber
                 Dim fixes = 0
                 While nDocID > 0
@@ -146,27 +145,27 @@ Partial Module modMain
             End If
             validator.setPages(ParseInteger(GetDataField(odbcDataReader, "NumPages"), "NumPages", True, 0, logs, currentLog), True, logs, currentLog)
             validator.setNotes(GetDataField(odbcDataReader, docNotesField), logs, currentLog)
-            Dim instr As Document = validator.Validate(logs, currentLog)
+            Dim document As Document = validator.Validate(logs, currentLog)
             Dim docId As Integer
             ' The validated paid amount decides whether receipt and fee rows are written in either
             ' mode.
-            Dim amountPaid As Decimal = instr.FilingFee
+            Dim amountPaid As Decimal = document.FilingFee
             Dim documentID As String
             ' In update mode only a document already found under this number is changed. If none
             ' is found, nothing is written.
-            If results = "Update Records" Then
+            If conversionMode = "Update Records" Then
                 docId = GetDocID(sqlDestConnection, docNumber, departmentID)
                 If docId > 0 Then
-                    Dim xid As Integer = GetDocInstrumentID(sqlDestConnection, docId)
+                    Dim docInstrumentID As Integer = GetDocInstrumentID(sqlDestConnection, docId)
                     Dim doc As Domain.Document = DataController.Documents.GetDocument(docNumber, departmentID)
-                    doc = UpdateExistingDocFields(doc, instr)
+                    doc = UpdateExistingDocFields(doc, document)
                     DataController.Documents.UpdateDocument(doc)
 
                     Dim docInstrument As DocumentInstrument = validator.ValidateDocInstrument(docId)
 
-                    Dim xdoc As DocumentInstrument = DataController.DocumentInstruments.GetDocInstrument(xid)
-                    xdoc = UpdateExistingDocInstrumentFields(xdoc, docInstrument)
-                    DataController.DocumentInstruments.UpdateDocumentInstrument(xdoc)
+                    Dim storedDocInstrument As DocumentInstrument = DataController.DocumentInstruments.GetDocInstrument(docInstrumentID)
+                    storedDocInstrument = UpdateExistingDocInstrumentFields(storedDocInstrument, docInstrument)
+                    DataController.DocumentInstruments.UpdateDocumentInstrument(storedDocInstrument)
                     If amountPaid > 0 Then
                         UpdateConvertedReceiptItems(sqlDestConnection, docId, doc.ReceiptID, docInstrument.InstrumentId, amountPaid)
                         UpdateConvertedTransactions(sqlDestConnection, docId, doc.ReceiptID, amountPaid)
@@ -180,15 +179,15 @@ Partial Module modMain
                     Dim nextRecPos As Integer = GetReceiptCount(sqlDestConnection) + 1
                     recNumber = "CO" & nextRecPos.ToString.PadLeft(6, "0"c)
 
-                    Dim newReceipt = New Receipt With {.ReceiptNumber = recNumber, .ReceiptDateTime = instr.RecordDateTime, .CreateDateTime = Now(), .Amount = amountPaid}
+                    Dim newReceipt = New Receipt With {.ReceiptNumber = recNumber, .ReceiptDateTime = document.RecordDateTime, .CreateDateTime = Now(), .Amount = amountPaid}
 
                     DataController.receipt.StoreReceipt(newReceipt)
                     newRecordID = GetNewRecordID(sqlDestConnection, "Receipts")
                     ' ReceiptID must be set before InsertDocRecord so the new document row carries
                     ' the receipt.
-                    instr.ReceiptID = newRecordID
+                    document.ReceiptID = newRecordID
                 End If
-                If InsertDocRecord(sqlDestConnection, instr) > 0 Then
+                If InsertDocRecord(sqlDestConnection, document) > 0 Then
                     docId = GetNewRecordID(sqlDestConnection, "Documents")
 
                     documentID = GetDataField(odbcDataReader, docImageLinkField)
