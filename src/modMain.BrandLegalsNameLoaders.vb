@@ -74,8 +74,6 @@ Partial Module modMain
                 ' Only a positive id counts as found. Zero or below skips the row without logging.
                 If nDocID > 0 Then
 
-                    Dim customDocNumber As Integer = 2
-
                     sDocNumber = GetDocNumber(conDest, nDocID)
                     ' The doc number goes onto the log only when the lookup returned one.
                     If Not String.IsNullOrEmpty(sDocNumber) Then
@@ -357,7 +355,7 @@ Partial Module modMain
         Dim partyName As String
         Dim partyType As String
 
-        Dim decNameDict As Dictionary(Of String, String)
+        Dim birthNameDict As Dictionary(Of String, String)
 
         ' And does not short-circuit, so on cancel one more row is read but not processed.
         While odbcReader.Read() And Not frmMain.CheckBoxCancel.Checked
@@ -370,14 +368,14 @@ Partial Module modMain
             imgLink = GetDataField(odbcReader, docImageLinkField)
 
             If (Not imgLink.Equals(imgLast) And Not (imgLast.Equals(""))) Then
-                decNameDict = New Dictionary(Of String, String)
-                decNameDict.Add(birthChildName, childNames)
-                decNameDict.Add(birthFatherName, fatherNames)
-                decNameDict.Add(birthMotherName, motherNames)
+                birthNameDict = New Dictionary(Of String, String)
+                birthNameDict.Add(birthChildName, childNames)
+                birthNameDict.Add(birthFatherName, fatherNames)
+                birthNameDict.Add(birthMotherName, motherNames)
                 ' The Error key exists only when a problem was recorded, so readers must check for
                 ' it rather than expect an empty value.
-                If Not (errorList.Equals("")) Then decNameDict.Add(errorMessageField, errorList)
-                namesData.Add(imgLast, decNameDict)
+                If Not (errorList.Equals("")) Then birthNameDict.Add(errorMessageField, errorList)
+                namesData.Add(imgLast, birthNameDict)
                 childNames = ""
                 fatherNames = ""
                 motherNames = ""
@@ -435,12 +433,12 @@ Partial Module modMain
 
         ' The last group is stored only when it has a child name.
         If Not childNames.Equals("") Then
-            decNameDict = New Dictionary(Of String, String)
-            decNameDict.Add(birthChildName, childNames)
-            decNameDict.Add(birthFatherName, fatherNames)
-            decNameDict.Add(birthMotherName, motherNames)
-            If Not (errorList.Equals("")) Then decNameDict.Add(errorMessageField, errorList)
-            namesData.Add(imgLast, decNameDict)
+            birthNameDict = New Dictionary(Of String, String)
+            birthNameDict.Add(birthChildName, childNames)
+            birthNameDict.Add(birthFatherName, fatherNames)
+            birthNameDict.Add(birthMotherName, motherNames)
+            If Not (errorList.Equals("")) Then birthNameDict.Add(errorMessageField, errorList)
+            namesData.Add(imgLast, birthNameDict)
         End If
 
         odbcReader.Close()
@@ -559,7 +557,7 @@ Partial Module modMain
     ''' </summary>
     Function formatDeathBirthDate(ByVal strDate As String, ByVal logs As List(Of ConversionLog), ByVal logTemplate As ConversionLog) As Date
 
-        Dim date8 As Date = New Date()
+        Dim parsedDate As Date = New Date()
 
         ' Any exception, including Substring on a string shorter than three characters, is
         ' swallowed and leaves the result at Date's default value, 01/01/0001.
@@ -583,18 +581,18 @@ Partial Module modMain
                         strDate = strDate.Substring(0, 3) & "0" & strDate.Substring(3)
                     End If
                 End If
-                date8 = ParseDateTime(strDate, STANDARD_DATE_FORMAT, deathBirthDate, True, Nothing, logs, logTemplate)
+                parsedDate = ParseDateTime(strDate, STANDARD_DATE_FORMAT, deathBirthDate, True, Nothing, logs, logTemplate)
             Else
                 ' A date with no separators is parsed as eight digits, MMddyyyy. A dashed or
                 ' slashed date is padded to MM/dd/yyyy first.
-                date8 = ParseDateTime(strDate, STANDARD_DEATH_DATE_FORMAT, deathBirthDate, True, Nothing, logs, logTemplate)
+                parsedDate = ParseDateTime(strDate, STANDARD_DEATH_DATE_FORMAT, deathBirthDate, True, Nothing, logs, logTemplate)
             End If
 
         Catch ex As Exception
 
         End Try
 
-        Return date8
+        Return parsedDate
 
     End Function
 

@@ -5,11 +5,9 @@ Imports System.IO
 Imports System.Deployment.Application
 Imports ConversionStorage.DataController
 Imports ConversionStorage.Domain
-Imports ObneLin.modMain
 
 Partial Module modMain
 
-#Region "New Code"
 #Region "Images"
 
     'Common Values for Tables
@@ -22,7 +20,6 @@ Partial Module modMain
     Public Sub ConvertImages(ByVal conSrc As Odbc.OdbcConnection, ByVal sqlDestConnection As SqlClient.SqlConnection)
         Dim dt As New DataTable
         Dim sqlCmd As New SqlClient.SqlCommand
-        Dim newDoc As Boolean
         Dim srcImagesPath As String
         Dim recCount As Integer = 0
         Dim query As String = String.Empty
@@ -53,7 +50,7 @@ Partial Module modMain
         sqlCmd.CommandText = query
         ' Example: resource_path "D:\Res" gives "D:\Res\Images\". SetAndMoveImages writes under
         ' this module-level value.
-        destinationPath = CStr(sqlCmd.ExecuteScalar & "\Images\")
+        destinationPath = sqlCmd.ExecuteScalar & "\Images\"
 
         query = "SELECT * FROM [Real Property_DOCS.TXT]"
         cmdSrc.CommandText = query
@@ -155,10 +152,10 @@ Partial Module modMain
                             ' e.g. "R-1234-0002.tif".
                             imgValidator.setFileName(docNumber & "-" & pageNumber.ToString.PadLeft(4, "0"c) + ".tif")
                             imgValidator.setRelativePath(imgDestPath)
-                            Dim logImage = New ConversionStorage.Domain.Image()
-                            logImage = imgValidator.Validate()
-                            If (IsNothing(logImage) = False) Then
-                                SetAndMoveImages(logImage, imgSrcPath & tifFile, destinationPath & imgDestPath, sqlDestConnection)
+                            Dim pageImage = New ConversionStorage.Domain.Image()
+                            pageImage = imgValidator.Validate()
+                            If (IsNothing(pageImage) = False) Then
+                                SetAndMoveImages(pageImage, imgSrcPath & tifFile, destinationPath & imgDestPath, sqlDestConnection)
                             End If
                             pageNumber = pageNumber + 1
                             tifFile = fileName & "_" & pageNumber.ToString.PadLeft(4, "0"c) + ".TIF"
@@ -203,9 +200,7 @@ Partial Module modMain
     ''' <param name="dest">The dest.</param>
     ''' <param name="con">The con.</param>
     Public Sub SetAndMoveImages(ByVal img As ConversionStorage.Domain.Image, ByVal sourceFile As String, ByVal dest As String, ByVal con As SqlClient.SqlConnection)
-        Dim documentName As String = img.FileName
         Dim documentId As Integer = img.DocID
-        Dim documentPath As String = img.RelativePath
         Dim pageNumber As Integer = img.PageNumber
         Dim fileName As String = img.FileName
         'If destination folder doesn't exist, create the destination folder.
@@ -254,7 +249,7 @@ Partial Module modMain
 
     End Sub
 
-    Public Sub SetAndMoveImages(ByVal images As List(Of ConversionStorage.Domain.Image), ByVal srcFileVal As Integer, ByVal src As String, ByVal dest As String, ByVal con As SqlClient.SqlConnection, ByVal cpymv As CopyOrMoveImage)
+    Public Sub SetAndMoveImages(ByVal images As List(Of ConversionStorage.Domain.Image), ByVal srcFileVal As Integer, ByVal src As String, ByVal dest As String, ByVal con As SqlClient.SqlConnection, ByVal copyOrMove As CopyOrMoveImage)
         ' Source files are numbered from srcFileVal with eight digits. For example, 120 reads
         ' 00000120.tif, then 00000121.tif. fileVal starts one lower because it is incremented
         ' before use.
@@ -262,9 +257,7 @@ Partial Module modMain
         For Each img In images
             fileVal += 1
             Dim fileName As String = fileVal.ToString.PadLeft(8, "0"c) & ".tif"
-            Dim documentName As String = img.FileName
             Dim documentId As Integer = img.DocID
-            Dim documentPath As String = img.RelativePath
             Dim pageNumber As Integer = img.PageNumber
             'If destination folder doesn't exist, create the destination folder.
             If Not Directory.Exists(dest) Then
@@ -275,14 +268,14 @@ Partial Module modMain
             ' one.
             If File.Exists(src & fileName) Then
                 'move file
-                If cpymv = CopyOrMoveImage.Move Then
+                If copyOrMove = CopyOrMoveImage.Move Then
                     Try
                         System.IO.File.Move(src & fileName, dest & "\" & img.FileName)
                     Catch ex As Exception
                         frmMain.WriteLogEntry(img.FileName & " image file already exists")
                     End Try
 
-                ElseIf cpymv = CopyOrMoveImage.CopySkip Then
+                ElseIf copyOrMove = CopyOrMoveImage.CopySkip Then
                     Try
                         File.Copy(src & fileName, dest & "\" & img.FileName, False)
                     Catch ex As Exception
@@ -315,15 +308,10 @@ Partial Module modMain
         Dim cmdDest = New SqlClient.SqlCommand
         Dim daSrc = New Odbc.OdbcDataAdapter
         Dim dtSrc = New DataTable
-        Dim commMinutesID As Integer
-        Dim recCount As Integer
-        Dim newDoc As Boolean
-        Dim hasCourtLink As Boolean
         Dim sqlStr As String
         Dim link As String
         Dim srcImagesPath As String
         Dim status As Status
-        Dim suppDataArray As String()
         Dim logs = New List(Of ConversionStorage.Domain.ConversionLog)
         cmdSrc.Connection = conSrc
         cmdDest.Connection = conDest
@@ -342,7 +330,7 @@ Partial Module modMain
         End If
         sqlStr = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
         cmdDest.CommandText = sqlStr
-        destinationPath = CStr(cmdDest.ExecuteScalar & "\Images\")
+        destinationPath = cmdDest.ExecuteScalar & "\Images\"
 
         ' Both lookups are keyed by the document's image link.
         Dim data As Dictionary(Of String, List(Of String)) = loadCommisionMinutesNamesData(conSrc, logs, comMinutesPartiesTable, "Commissioners Minutes Party Names")
@@ -390,8 +378,6 @@ Partial Module modMain
         cmdDest.Dispose()
 
     End Sub
-
-#End Region
 
 #End Region
 

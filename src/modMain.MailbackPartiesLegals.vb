@@ -168,11 +168,11 @@ Partial Module modMain
     ''' used elsewhere.
     ''' </summary>
     Function InsertDocRecord(con As SqlClient.SqlConnection, d As ConversionStorage.Domain.Document) As Integer
-        Dim doID As Integer
+        Dim docID As Integer
         Try
             DataController.Documents.StoreDocument(d)
             ' The ID is read back after the insert, so this call must come after StoreDocument.
-            doID = GetNewRecordID(con, "Documents")
+            docID = GetNewRecordID(con, "Documents")
         Catch ex As Exception
             WriteConversionLog(0,
                                d.DocNumber,
@@ -184,9 +184,9 @@ Partial Module modMain
                                ConversionSections.Documents.ToString(),
                                EventType.Exception.ToString())
 
-            doID = 0
+            docID = 0
         End Try
-        Return doID
+        Return docID
 
     End Function
 
@@ -195,7 +195,7 @@ Partial Module modMain
         Dim dt As New DataTable
         Dim sqlDestCmd As New SqlCommand
         Dim odbcDataReader As OdbcDataReader
-        Dim sqlWhere As String
+        Dim strQuery As String
         Dim strSourceTable As String
         Dim logs As New List(Of ConversionStorage.Domain.ConversionLog)
         Dim status As Status
@@ -212,8 +212,8 @@ Partial Module modMain
 
         ' Ordering by DocImageLink keeps each document's parties together. Sort numbers are
         ' assigned per row in read order.
-        sqlWhere = "SELECT * FROM " & strSourceTable & " ORDER BY DocImageLink "
-        odbcSrcCmd.CommandText = sqlWhere
+        strQuery = "SELECT * FROM " & strSourceTable & " ORDER BY DocImageLink "
+        odbcSrcCmd.CommandText = strQuery
         If System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed Or (Not frmMain.chkDataTable.Checked) Then
             odbcCountCmd.CommandText = "SELECT COUNT(*) FROM " & strSourceTable
             intRows = Val(odbcCountCmd.ExecuteScalar & "")
@@ -318,8 +318,8 @@ Partial Module modMain
     ''' </summary>
     Sub ConvertBrandParties(ByVal conSrc As OdbcConnection, ByVal conDest As SqlConnection)
 
-        Dim sqlSrcCmd As New OdbcCommand
-        sqlSrcCmd.Connection = conSrc
+        Dim odbcSrcCmd As New OdbcCommand
+        odbcSrcCmd.Connection = conSrc
         Dim da As New OdbcDataAdapter
         Dim sqlDestCmd As New SqlCommand
         sqlDestCmd.Connection = conDest
@@ -328,14 +328,14 @@ Partial Module modMain
         Dim logs As New List(Of ConversionStorage.Domain.ConversionLog)
         ' No ORDER BY, so sort numbers follow the order the driver returns rows.
         Dim strQuery As String = "SELECT * FROM [Brands_NAMS.TXT]"
-        sqlSrcCmd.CommandText = strQuery
-        da.SelectCommand = sqlSrcCmd
+        odbcSrcCmd.CommandText = strQuery
+        da.SelectCommand = odbcSrcCmd
 
         da.Fill(dt)
 
         Dim intRows As Integer = dt.Rows.Count
         Dim status As New Status(intRows)
-        Dim odbcDataReader As OdbcDataReader = sqlSrcCmd.ExecuteReader()
+        Dim odbcDataReader As OdbcDataReader = odbcSrcCmd.ExecuteReader()
         While (odbcDataReader.Read)
             ' Cancel is checked before each row, and the status shows "Cancelled" when it stops
             ' here.
@@ -348,7 +348,7 @@ Partial Module modMain
         End While
 
         odbcDataReader.Close()
-        sqlSrcCmd.Dispose()
+        odbcSrcCmd.Dispose()
         sqlDestCmd.Dispose()
 
     End Sub

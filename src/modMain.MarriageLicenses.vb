@@ -19,7 +19,6 @@ Partial Module modMain
         Dim commandSrc = New OdbcCommand
         commandSrc.Connection = conSrc
 
-        Dim defaultLog As New ConversionLog With {.DocNumber = "Unknown", .ConversionSection = GlobalMethods.ConversionSections.Birth.ToString}
 
         Dim dataAdapter As New OdbcDataAdapter
         Dim srcdataTable As New DataTable
@@ -29,7 +28,7 @@ Partial Module modMain
         ' The table is filled only to get a row count for the status form. The rows themselves are
         ' read again through the reader below.
         dataAdapter.Fill(srcdataTable)
-        Dim frmStatus As New Status(srcdataTable.Rows.Count)
+        Dim status As New Status(srcdataTable.Rows.Count)
         Dim odbcDataReader = commandSrc.ExecuteReader()
 
         'Variables to hold field data FROM sql
@@ -46,13 +45,12 @@ Partial Module modMain
 
         Dim grantorList As New List(Of String)
         Dim granteeList As New List(Of String)
-        Dim reference As String = ""
         Dim dictionaryHolderTemp As New Dictionary(Of String, List(Of String))
         ' The cancel box is checked before each row. A cancelled run still falls through and
         ' stores the group it was building.
         While odbcDataReader.Read And Not frmMain.CheckBoxCancel.Checked
-            frmStatus.incrementCount()
-            frmStatus.UpdateStatus("Loading " + dataType, False)
+            status.incrementCount()
+            status.UpdateStatus("Loading " + dataType, False)
             'get field data for current row
             partyType = GetDataField(odbcDataReader, sPartyTypeField)
             party = GetDataField(odbcDataReader, "Name")
@@ -74,7 +72,6 @@ Partial Module modMain
                 namesLookup.Add(beforeImageLink, dictionaryHolderTemp)
                 grantorList = New List(Of String)
                 granteeList = New List(Of String)
-                reference = ""
             End If
 
 
@@ -141,17 +138,17 @@ Partial Module modMain
         commandSrc.CommandText = query
         dataAdapter.SelectCommand = commandSrc
         dataAdapter.Fill(srcdataTable)
-        Dim frmStatus As New Status(srcdataTable.Rows.Count)
+        Dim status As New Status(srcdataTable.Rows.Count)
         Dim odbcDataReader = commandSrc.ExecuteReader()
 
         While odbcDataReader.Read()
             If frmMain.CheckBoxCancel.Checked Then
-                frmStatus.UpdateMessage("Cancelled", True)
+                status.UpdateMessage("Cancelled", True)
                 Exit While
             End If
-            frmStatus.incrementCount()
+            status.incrementCount()
             Dim imageLink As String = GetDataField(odbcDataReader, docImageLinkField)
-            frmStatus.UpdateStatus("Converting ML# " + GetDataField(odbcDataReader, marriageLicenseNumberField), False)
+            status.UpdateStatus("Converting ML# " + GetDataField(odbcDataReader, marriageLicenseNumberField), False)
             Dim addresses As New Dictionary(Of String, String)
             Try
                 ' Item throws KeyNotFoundException when the image link has no entry. The catch
@@ -207,24 +204,24 @@ Partial Module modMain
             Dim imageLink As String = GetDataField(odbcDataReader, docImageLinkField)
 
             Dim deptName = "Marriage"
-            Dim deptIDMs As Integer = GetDepartmentID(conDest, deptName)
-            oDocumentsValidator.setDepartmentID(deptIDMs)
+            Dim deptID As Integer = GetDepartmentID(conDest, deptName)
+            oDocumentsValidator.setDepartmentID(deptID)
 
 
-            Dim leasingNumber = GetDataField(odbcDataReader, marriageLicenseNumberField)
-            Dim deedCode = GetDataField(odbcDataReader, "DocType")
+            Dim licenseNumber = GetDataField(odbcDataReader, marriageLicenseNumberField)
+            Dim docType = GetDataField(odbcDataReader, "DocType")
             ' A row is converted only when it has both a name set and a DocType. Otherwise it
             ' falls to the Invalid_Entry log at the end.
-            If Not IsNothing(docNames) And Not String.IsNullOrEmpty(deedCode) Then
-                oDocumentsValidator.setInstrumentName(conDest, deedCode, True, logs, logTemplate)
+            If Not IsNothing(docNames) And Not String.IsNullOrEmpty(docType) Then
+                oDocumentsValidator.setInstrumentName(conDest, docType, True, logs, logTemplate)
 
-                leasingNumber = Cleaner.cleanText(leasingNumber, logs, logTemplate)
-                leasingNumber = GlobalMethods.FixDocumentNumbers(leasingNumber)
+                licenseNumber = Cleaner.cleanText(licenseNumber, logs, logTemplate)
+                licenseNumber = GlobalMethods.FixDocumentNumbers(licenseNumber)
 
-                validatorML.setLicenseNumber(leasingNumber)
-                logTemplate.DocNumber = leasingNumber
-                oDocumentsValidator.setDocNumber(leasingNumber)
-                docNumToLog = leasingNumber
+                validatorML.setLicenseNumber(licenseNumber)
+                logTemplate.DocNumber = licenseNumber
+                oDocumentsValidator.setDocNumber(licenseNumber)
+                docNumToLog = licenseNumber
 
                 Dim recordDate As String = GetDataField(odbcDataReader, recordDateField)
                 Dim recordTime As String = GetDataField(odbcDataReader, recordTimeField)
@@ -235,13 +232,13 @@ Partial Module modMain
                 oDocumentsValidator.setRecordingDateTime(RecordDateTime, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, logTemplate)
                 ' The recording timestamp also serves as the application date.
                 validatorML.setApplicationDate(RecordDateTime, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, logTemplate)
-                Dim lDate As String = GetDataField(odbcDataReader, marriageDateField)
+                Dim marriageDateString As String = GetDataField(odbcDataReader, marriageDateField)
                 ' A marriage date of all zeros means no date. In that case neither the document
                 ' date nor the marriage date is set.
-                If Not IsNothing(lDate) And Not lDate.StartsWith("00000000") Then
-                    Dim deedDate As DateTime = ParseDateTime(lDate, DATE_FORMAT, marriageDateField, True, Nothing, logs, logTemplate)
-                    oDocumentsValidator.setDocumentDate(deedDate, True, logs, logTemplate)
-                    validatorML.setMarrigeDate(deedDate, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, logTemplate)
+                If Not IsNothing(marriageDateString) And Not marriageDateString.StartsWith("00000000") Then
+                    Dim marriageDate As DateTime = ParseDateTime(marriageDateString, DATE_FORMAT, marriageDateField, True, Nothing, logs, logTemplate)
+                    oDocumentsValidator.setDocumentDate(marriageDate, True, logs, logTemplate)
+                    validatorML.setMarrigeDate(marriageDate, DATE_TIME_FORMAT, DEFAULT_DATE, True, logs, logTemplate)
                 End If
                 Dim instrVol As String = GetDataField(odbcDataReader, docBookField)
                 Dim instrBook As String = GetDataField(odbcDataReader, docVolField)
@@ -296,8 +293,8 @@ Partial Module modMain
                 ' passed to setNotes in turn.
                 oDocumentsValidator.setNotes(GetDataField(odbcDataReader, docNotesField), logs, logTemplate)
                 If Not docNoteList Is Nothing AndAlso docNoteList.Count > 0 Then
-                    For Each romark In docNoteList
-                        oDocumentsValidator.setNotes(romark, logs, logTemplate)
+                    For Each remark In docNoteList
+                        oDocumentsValidator.setNotes(remark, logs, logTemplate)
                     Next
                 End If
 
@@ -353,15 +350,15 @@ Partial Module modMain
 
                     ' A missing Groom or Bride key throws KeyNotFoundException and is caught by
                     ' the outer handler, which logs it as a record exception.
-                    processGroomPartyOneData(docNames(groomNameType), conDest, recordingID, leasingNumber, logTemplate, logs, licenseID)
+                    processGroomPartyOneData(docNames(groomNameType), conDest, recordingID, licenseNumber, logTemplate, logs, licenseID)
 
-                    processBridePartyTwoData(docNames(brideNameType), conDest, recordingID, leasingNumber, logTemplate, logs, licenseID)
+                    processBridePartyTwoData(docNames(brideNameType), conDest, recordingID, licenseNumber, logTemplate, logs, licenseID)
 
                     ' Only the two named parties are converted. A third name is just logged, with
                     ' its value kept in NewValue.
                     If docNames.Count > 2 Then
-                        Dim dicLog01 = New ConversionLog With {.DocID = recordingID _
-                                        , .DocNumber = leasingNumber _
+                        Dim extraNamesLog = New ConversionLog With {.DocID = recordingID _
+                                        , .DocNumber = licenseNumber _
                                         , .OriginalValue = String.Empty _
                                         , .NewValue = docNames(otherNameType) _
                                         , .Exception = "More than two names" _
@@ -369,7 +366,7 @@ Partial Module modMain
                                         , .Comment = "Addtional name one marriage license record" _
                                         , .ConversionSection = GlobalMethods.ConversionSections.Marriage.ToString _
                                         , .Type = GlobalMethods.EventType.Exception.ToString}
-                        logs.Add(dicLog01)
+                        logs.Add(extraNamesLog)
 
                     End If
                 End If
@@ -392,8 +389,8 @@ Partial Module modMain
 
                     End If
                 Catch iex As Exception
-                    Dim dicLog02 = New ConversionLog With {.DocID = recordingID _
-                                    , .DocNumber = leasingNumber _
+                    Dim imageLog = New ConversionLog With {.DocID = recordingID _
+                                    , .DocNumber = licenseNumber _
                                     , .OriginalValue = String.Empty _
                                     , .NewValue = String.Empty _
                                     , .Exception = iex.Message _
@@ -401,11 +398,11 @@ Partial Module modMain
                                     , .Comment = "Exception processing document images" _
                                     , .ConversionSection = GlobalMethods.ConversionSections.Marriage.ToString _
                                     , .Type = GlobalMethods.EventType.Exception.ToString}
-                    logs.Add(dicLog02)
+                    logs.Add(imageLog)
                 End Try
             Else
-                Dim dicLog10 = New ConversionLog With {.DocID = recordingID _
-                                , .DocNumber = leasingNumber _
+                Dim invalidLog = New ConversionLog With {.DocID = recordingID _
+                                , .DocNumber = licenseNumber _
                                 , .OriginalValue = String.Empty _
                                 , .NewValue = String.Empty _
                                 , .Exception = "Invalid Marriage Document" _
@@ -413,13 +410,13 @@ Partial Module modMain
                                 , .Comment = "Marriage Record with no Doc type and no names Document not converted" _
                                 , .ConversionSection = GlobalMethods.ConversionSections.Marriage.ToString _
                                 , .Type = GlobalMethods.EventType.Invalid_Entry.ToString}
-                logs.Add(dicLog10)
+                logs.Add(invalidLog)
             End If
 
         Catch ex As Exception
             ' DocID and DocNumber hold whatever was set before the failure, which may be 0 and
             ' empty.
-            Dim dicLog03 = New ConversionLog With {.DocID = recordingID _
+            Dim exceptionLog = New ConversionLog With {.DocID = recordingID _
                 , .DocNumber = docNumToLog _
                 , .OriginalValue = String.Empty _
                 , .NewValue = String.Empty _
@@ -428,7 +425,7 @@ Partial Module modMain
                 , .Comment = "Exception occurred writing marriage license record" _
                 , .ConversionSection = GlobalMethods.ConversionSections.Marriage.ToString _
                 , .Type = GlobalMethods.EventType.Exception.ToString}
-            logs.Add(dicLog03)
+            logs.Add(exceptionLog)
         End Try
         ' Final flush so logs from every path, including the invalid and exception branches, are
         ' stored once per row.
@@ -457,33 +454,33 @@ Partial Module modMain
                 Parties.StoreParties(partyList)
             End If
 
-            Dim mpValData As New MarriagePartiesValidator
-            mpValData.setLicenseID(licenseId)
-            mpValData.setType(MarriagePartiesValidator.Type.Bride)
+            Dim brideValidator As New MarriagePartiesValidator
+            brideValidator.setLicenseID(licenseId)
+            brideValidator.setType(MarriagePartiesValidator.Type.Bride)
 
-            Dim brdName As String = brideFullName
-            Dim brdMiddleName As String = ""
+            Dim lastName As String = brideFullName
+            Dim firstName As String = ""
 
-            Dim brdSuffix As String = ""
+            Dim middleName As String = ""
 
 
             ' The first word becomes the last name. The second word becomes the first name.
             ' Everything after that becomes the middle name. For example, "SMITH MARY ANN" gives
             ' last SMITH, first MARY, middle ANN. A single word fills only the last name.
-            If brdName.Contains(" ") Then
-                brdMiddleName = brdName.Substring(brdName.IndexOf(" ") + 1)
-                brdName = brdName.Substring(0, brdName.IndexOf(" "))
+            If lastName.Contains(" ") Then
+                firstName = lastName.Substring(lastName.IndexOf(" ") + 1)
+                lastName = lastName.Substring(0, lastName.IndexOf(" "))
             End If
-            If brdMiddleName.Contains(" ") Then
-                brdSuffix = brdMiddleName.Substring(brdMiddleName.IndexOf(" ") + 1)
-                brdMiddleName = brdMiddleName.Substring(0, brdMiddleName.IndexOf(" "))
+            If firstName.Contains(" ") Then
+                middleName = firstName.Substring(firstName.IndexOf(" ") + 1)
+                firstName = firstName.Substring(0, firstName.IndexOf(" "))
             End If
 
             ' A space left in the remainder means four or more words. It is logged as
             ' Too_Many_Names, but the record is still stored. For example, "SMITH MARY ANN LEE"
             ' keeps "ANN LEE" as the middle name.
-            If brdSuffix.Contains(" ") Then
-                Dim dicLog11 As New ConversionLog With {.DocID = iDocID _
+            If middleName.Contains(" ") Then
+                Dim tooManyNamesLog As New ConversionLog With {.DocID = iDocID _
                       , .DocNumber = docNumToLog _
                       , .OriginalValue = String.Empty _
                       , .NewValue = brideFullName _
@@ -492,20 +489,20 @@ Partial Module modMain
                       , .Comment = "Bride Name Issue" _
                       , .ConversionSection = GlobalMethods.ConversionSections.Marriage.ToString _
                       , .Type = GlobalMethods.EventType.Too_Many_Names.ToString}
-                logs.Add(dicLog11)
+                logs.Add(tooManyNamesLog)
             End If
 
 
-            mpValData.setFirstName(brdMiddleName, True, logs, logTemplate)
-            mpValData.setMiddleName(brdSuffix, True, logs, logTemplate)
-            mpValData.setLastName(brdName, True, logs, logTemplate)
+            brideValidator.setFirstName(firstName, True, logs, logTemplate)
+            brideValidator.setMiddleName(middleName, True, logs, logTemplate)
+            brideValidator.setLastName(lastName, True, logs, logTemplate)
 
             Dim validatedMP As New Domain.MarriageParty
-            validatedMP = mpValData.Validate
+            validatedMP = brideValidator.Validate
             mpList.Add(validatedMP)
             DataController.MarriageParty.StoreMarriageParties(mpList)
         Catch ex As Exception
-            Dim dicLog04 As New ConversionLog With {.DocID = iDocID _
+            Dim exceptionLog As New ConversionLog With {.DocID = iDocID _
                   , .DocNumber = docNumToLog _
                   , .OriginalValue = String.Empty _
                   , .NewValue = String.Empty _
@@ -514,7 +511,7 @@ Partial Module modMain
                   , .Comment = "Exception occurred writing marriage bride/party one record" _
                   , .ConversionSection = GlobalMethods.ConversionSections.Parties.ToString _
                   , .Type = GlobalMethods.EventType.Exception.ToString}
-            logs.Add(dicLog04)
+            logs.Add(exceptionLog)
         End Try
         ' Flushes bride logs here, so they are stored even when the caller has no logs left to
         ' flush.

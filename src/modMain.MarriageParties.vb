@@ -26,9 +26,7 @@ Partial Module modMain
             groom.PartyType = GlobalMethods.PartyTypes.Groom
             groom.SortOrder = 1
 
-            Dim groomParty As Party
-            groomParty = groom
-            parties.Add(groomParty)
+            parties.Add(groom)
 
             If parties.Any Then
                 ' The Party row is stored before validation runs, so it is saved even if
@@ -77,9 +75,7 @@ Partial Module modMain
                     conversionLog.ConversionSection = GlobalMethods.ConversionSections.Marriage.ToString()
                     conversionLog.Type = GlobalMethods.EventType.Too_Many_Names.ToString()
 
-                    Dim conversionLogWitness As ConversionLog
-                    conversionLogWitness = conversionLog
-                    logs.Add(conversionLogWitness)
+                    logs.Add(conversionLog)
 
                     ' The last part is tried as a suffix. For "SMITH JOHN ROBERT JR" it is "JR";
                     ' if checkValidSuffix accepts it, the middle name shrinks to "ROBERT",
@@ -121,9 +117,7 @@ Partial Module modMain
             conversionLog.ConversionSection = GlobalMethods.ConversionSections.Parties.ToString()
             conversionLog.Type = GlobalMethods.EventType.Exception.ToString()
 
-            Dim conversionLogWitness As ConversionLog
-            conversionLogWitness = conversionLog
-            logs.Add(conversionLogWitness)
+            logs.Add(conversionLog)
 
         End Try
 
@@ -216,9 +210,7 @@ Partial Module modMain
             conversionLog.ConversionSection = GlobalMethods.ConversionSections.Parties.ToString()
             conversionLog.Type = GlobalMethods.EventType.Exception.ToString()
 
-            Dim conversionLogWitness As ConversionLog
-            conversionLogWitness = conversionLog
-            logs.Add(conversionLogWitness)
+            logs.Add(conversionLog)
 
         End Try
 
@@ -231,7 +223,7 @@ Partial Module modMain
     ''' </summary>
     Public Sub ProcessMarriagePartiesFromDBTable(ByVal dr As OdbcDataReader, ByVal conDest As SqlConnection, ByVal iDocID As Integer, ByVal docNumToLog As String, ByVal logs As List(Of ConversionLog), licenseId As Integer?)
         Try
-            Dim curDate As String
+            Dim licenseNumber As String
             Dim cmd As New OdbcCommand
             Dim readCount As Integer
             Dim selectCount As Integer
@@ -242,13 +234,13 @@ Partial Module modMain
             conversionLog.ConversionSection = GlobalMethods.ConversionSections.Marriage.ToString
 
             'SELECT * From parties
-            curDate = CStr(GlobalMethods.getDataFieldAsInteger(dr, marriageLicenseNumberField))
-            curDate = Cleaner.cleanText(curDate, logs, conversionLog)
+            licenseNumber = CStr(GlobalMethods.getDataFieldAsInteger(dr, marriageLicenseNumberField))
+            licenseNumber = Cleaner.cleanText(licenseNumber, logs, conversionLog)
             ' ODBC binds "?" placeholders by position, so the parameter name is not used for
             ' matching. Clearing first keeps exactly one value on the reused command.
             cmd.CommandText = "SELECT *" & " FROM " & " WHERE LicenseNumber = ?"
             cmd.Parameters.Clear()
-            cmd.Parameters.AddWithValue("LicenseNumber", curDate)
+            cmd.Parameters.AddWithValue("LicenseNumber", licenseNumber)
             adapter.SelectCommand = cmd
 
             ' The filled table is used only to get the row count shown in the debug output.
@@ -273,7 +265,7 @@ Partial Module modMain
             'SELECT * From parties
             cmd.CommandText = "SELECT *" & " FROM " & " WHERE LicenseNumber = ?"
             cmd.Parameters.Clear()
-            cmd.Parameters.AddWithValue("LicenseNumber", curDate)
+            cmd.Parameters.AddWithValue("LicenseNumber", licenseNumber)
             adapter.SelectCommand = cmd
 
             adapter.Fill(myTable)
@@ -305,9 +297,7 @@ Partial Module modMain
             conversionLog.ConversionSection = GlobalMethods.ConversionSections.Parties.ToString()
             conversionLog.Type = GlobalMethods.EventType.Exception.ToString()
 
-            Dim conversionLogWitness As ConversionLog
-            conversionLogWitness = conversionLog
-            logs.Add(conversionLogWitness)
+            logs.Add(conversionLog)
 
         End Try
 
@@ -324,7 +314,7 @@ Partial Module modMain
     ''' been logged and the logs flushed.
     ''' </summary>
     Public Function ProcessMarriageParties(ByVal dr As OdbcDataReader, ByVal conDest As SqlConnection, count As Integer, total As Integer, ByVal logs As List(Of ConversionLog), licenseId As Integer?, type As MarriagePartiesValidator.Type) As Integer
-        Dim validationFix As New MarriagePartiesValidator()
+        Dim validator As New MarriagePartiesValidator()
 
         Dim DocID As Integer = 0
         Dim DocNumber As String = String.Empty
@@ -336,59 +326,59 @@ Partial Module modMain
 
         Try
 
-            validationFix.setLicenseID(licenseId)
-            validationFix.setType(type)
+            validator.setLicenseID(licenseId)
+            validator.setType(type)
             ' Fields are pulled from the reader in this fixed order; a setter that throws skips
             ' every field after it.
-            validationFix.setFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setSuffix(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setAltFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setAltMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setAltLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setSSN(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setBirthName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setMaidenName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setSuffix(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setAltFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setAltMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setAltLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setSSN(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setBirthName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setMaidenName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
             
-            validationFix.setPOB(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setBirthplace(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setPOB(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setBirthplace(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
-            validationFix.setStreet(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setStreet(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
             ' The state setter also gets the destination connection, unlike the other address
             ' setters.
-            validationFix.setState(GlobalMethods.GetDataField(dr, ""), conDest, True, logs, conversionLog)
-            validationFix.setZip(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setResidenceCounty(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setState(GlobalMethods.GetDataField(dr, ""), conDest, True, logs, conversionLog)
+            validator.setZip(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setResidenceCounty(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
-            validationFix.setPrevMarriageLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setApproximateEndDate(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setFelonyLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setCourtType(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setProofDescription(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setPrevMarriageLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setApproximateEndDate(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setFelonyLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setCourtType(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setProofDescription(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
-            validationFix.setBirthCounty(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setBirthCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setTelephoneNumber(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setEmailAddress(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setPreviousPartner(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setBirthCounty(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setBirthCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setTelephoneNumber(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setEmailAddress(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setPreviousPartner(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
-            validationFix.setProofTypeID(GlobalMethods.GetDataField(dr, ""))
-            validationFix.setRaceID(GlobalMethods.GetDataField(dr, ""))
-            validationFix.setEndReasonID(GlobalMethods.GetDataField(dr, ""))
-
-
-            validationFix.setMarriageCount(GlobalMethods.GetDataField(dr, ""))
-            validationFix.setCollege(GlobalMethods.GetDataField(dr, ""))
-            validationFix.setEducation(GlobalMethods.GetDataField(dr, ""))
-            validationFix.setGender(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setProofAge(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            validationFix.setClassification(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setProofTypeID(GlobalMethods.GetDataField(dr, ""))
+            validator.setRaceID(GlobalMethods.GetDataField(dr, ""))
+            validator.setEndReasonID(GlobalMethods.GetDataField(dr, ""))
 
 
-            validationFix.setDOB(GlobalMethods.GetDataField(dr, ""))
-            validationFix.setDateEnded(GlobalMethods.GetDataField(dr, ""))
+            validator.setMarriageCount(GlobalMethods.GetDataField(dr, ""))
+            validator.setCollege(GlobalMethods.GetDataField(dr, ""))
+            validator.setEducation(GlobalMethods.GetDataField(dr, ""))
+            validator.setGender(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setProofAge(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            validator.setClassification(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+
+
+            validator.setDOB(GlobalMethods.GetDataField(dr, ""))
+            validator.setDateEnded(GlobalMethods.GetDataField(dr, ""))
 
 
 
@@ -397,40 +387,40 @@ Partial Module modMain
             ' False.
             Dim felony As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
             Dim FelonyValue As Boolean = (felony = "Y") Or (felony = "Yes") Or (felony = "T") Or (felony = "True")
-            validationFix.setHasFelonyConviction(FelonyValue)
+            validator.setHasFelonyConviction(FelonyValue)
 
             Dim isFirstMarriage As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
             Dim isFirstMarriageValue As Boolean = (isFirstMarriage = "Y") Or (isFirstMarriage = "Yes") Or (isFirstMarriage = "T") Or (isFirstMarriage = "True")
-            validationFix.setIsFirstMarriage(isFirstMarriageValue, True, logs, conversionLog)
+            validator.setIsFirstMarriage(isFirstMarriageValue, True, logs, conversionLog)
 
             Dim haveNeverBeenMarried As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
             Dim haveNeverBeenMarriedValue As Boolean = (haveNeverBeenMarried = "Y") Or (haveNeverBeenMarried = "Yes") Or (haveNeverBeenMarried = "T") Or (haveNeverBeenMarried = "True")
-            validationFix.setOtherNotMarried(haveNeverBeenMarriedValue, True, logs, conversionLog)
+            validator.setOtherNotMarried(haveNeverBeenMarriedValue, True, logs, conversionLog)
 
             Dim WasMarriageVoluntary As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
             Dim WasMarriageVoluntaryValue As Boolean = (WasMarriageVoluntary = "Y") Or (WasMarriageVoluntary = "Yes") Or (WasMarriageVoluntary = "T") Or (WasMarriageVoluntary = "True")
-            validationFix.setVoluntaryContribution(WasMarriageVoluntaryValue, True, logs, conversionLog)
+            validator.setVoluntaryContribution(WasMarriageVoluntaryValue, True, logs, conversionLog)
 
             Dim EitherMarried As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
             Dim EitherMarriedValue As Boolean = (EitherMarried = "Y") Or (EitherMarried = "Yes") Or (EitherMarried = "T") Or (EitherMarried = "True")
-            validationFix.setEitherMarried(EitherMarriedValue, True, logs, conversionLog)
+            validator.setEitherMarried(EitherMarriedValue, True, logs, conversionLog)
 
-            Dim relatedtoappli As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
-            Dim relatedtoappliValue As Boolean = (relatedtoappli = "Y") Or (relatedtoappli = "Yes") Or (relatedtoappli = "T") Or (relatedtoappli = "True")
-            validationFix.setRelatedToApplicant(relatedtoappliValue, True, logs, conversionLog)
+            Dim relatedToApplicant As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
+            Dim relatedToApplicantValue As Boolean = (relatedToApplicant = "Y") Or (relatedToApplicant = "Yes") Or (relatedToApplicant = "T") Or (relatedToApplicant = "True")
+            validator.setRelatedToApplicant(relatedToApplicantValue, True, logs, conversionLog)
 
             Dim DelinquentSupport As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
             Dim DelinquentSupportValue As Boolean = (DelinquentSupport = "Y") Or (DelinquentSupport = "Yes") Or (DelinquentSupport = "T") Or (DelinquentSupport = "True")
-            validationFix.setDelinquentSupport(DelinquentSupportValue, True, logs, conversionLog)
+            validator.setDelinquentSupport(DelinquentSupportValue, True, logs, conversionLog)
 
             Dim DivorcedLast30Days As String = Cleaner.cleanText(GlobalMethods.GetDataField(dr, ""), logs, conversionLog)
             Dim DivorcedLast30DaysValue As Boolean = (DivorcedLast30Days = "Y") Or (DivorcedLast30Days = "Yes") Or (DivorcedLast30Days = "T") Or (DivorcedLast30Days = "True")
-            validationFix.setDivorcedLast30(DivorcedLast30DaysValue, True, logs, conversionLog)
+            validator.setDivorcedLast30(DivorcedLast30DaysValue, True, logs, conversionLog)
 
             Dim marriageParty As New MarriageParty
 
             ' The validator's result replaces the placeholder instance created on the line above.
-            marriageParty = validationFix.Validate()
+            marriageParty = validator.Validate()
 
             DataController.MarriageParty.StoreMarriageParties(New List(Of MarriageParty) From {marriageParty})
 
@@ -453,9 +443,7 @@ Partial Module modMain
             conversionLog2.ConversionSection = GlobalMethods.ConversionSections.Parties.ToString()
             conversionLog2.Type = GlobalMethods.EventType.Exception.ToString()
 
-            Dim conversionLogWitness2 As ConversionLog
-            conversionLogWitness2 = conversionLog2
-            logs.Add(conversionLogWitness2)
+            logs.Add(conversionLog2)
 
         End Try
 
@@ -487,50 +475,50 @@ Partial Module modMain
         Try
 
             'setup mother
-            Dim motherValidationFix As New MarriagePartyParentsValidator()
-            motherValidationFix.setPartyID(partyID)
-            motherValidationFix.setType(MarriagePartyParentsValidator.Type.Mother)
-            motherValidationFix.setFullName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            motherValidationFix.setFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            motherValidationFix.setMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            motherValidationFix.setLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            motherValidationFix.setMaidenName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            Dim motherValidator As New MarriagePartyParentsValidator()
+            motherValidator.setPartyID(partyID)
+            motherValidator.setType(MarriagePartyParentsValidator.Type.Mother)
+            motherValidator.setFullName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setMaidenName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
             ' setPOB takes the destination connection where the other setters take the True flag.
-            motherValidationFix.setPOB(GlobalMethods.GetDataField(dr, ""), conDest, logs, conversionLog)
-            motherValidationFix.setLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setPOB(GlobalMethods.GetDataField(dr, ""), conDest, logs, conversionLog)
+            motherValidator.setLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
-            motherValidationFix.setAddress(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            motherValidationFix.setCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setAddress(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
             ' The state setter needs the destination connection here, just as it does for the
             ' parties.
-            motherValidationFix.setState(GlobalMethods.GetDataField(dr, ""), conDest, True, logs, conversionLog)
-            motherValidationFix.setZip(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            motherValidator.setState(GlobalMethods.GetDataField(dr, ""), conDest, True, logs, conversionLog)
+            motherValidator.setZip(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
             Dim motherParty As New MarriagePartyParent
-            motherParty = motherValidationFix.Validate()
+            motherParty = motherValidator.Validate()
             ' The mother is only added to the list here and not stored yet. If anything for the
             ' father throws, neither parent is stored.
             marriagePartyParents.Add(motherParty) ' put the mother in the list
 
             'setup father 
-            Dim fatherValidationFix As New MarriagePartyParentsValidator()
-            fatherValidationFix.setPartyID(partyID)
-            fatherValidationFix.setType(MarriagePartyParentsValidator.Type.Father)
-            fatherValidationFix.setFullName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            fatherValidationFix.setFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            fatherValidationFix.setMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            fatherValidationFix.setLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            fatherValidationFix.setMaidenName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            fatherValidationFix.setPOB(GlobalMethods.GetDataField(dr, ""), conDest, logs, conversionLog)
-            fatherValidationFix.setLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            Dim fatherValidator As New MarriagePartyParentsValidator()
+            fatherValidator.setPartyID(partyID)
+            fatherValidator.setType(MarriagePartyParentsValidator.Type.Father)
+            fatherValidator.setFullName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setFirstName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setMiddleName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setLastName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setMaidenName(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setPOB(GlobalMethods.GetDataField(dr, ""), conDest, logs, conversionLog)
+            fatherValidator.setLocation(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
-            fatherValidationFix.setAddress(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            fatherValidationFix.setCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
-            fatherValidationFix.setState(GlobalMethods.GetDataField(dr, ""), conDest, True, logs, conversionLog)
-            fatherValidationFix.setZip(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setAddress(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setCity(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
+            fatherValidator.setState(GlobalMethods.GetDataField(dr, ""), conDest, True, logs, conversionLog)
+            fatherValidator.setZip(GlobalMethods.GetDataField(dr, ""), True, logs, conversionLog)
 
             Dim fatherParty As New MarriagePartyParent
-            fatherParty = fatherValidationFix.Validate()
+            fatherParty = fatherValidator.Validate()
             marriagePartyParents.Add(fatherParty) ' put the father in the list
 
             ' Both parents are stored in one call, after both have been validated.
@@ -551,9 +539,7 @@ Partial Module modMain
             conversionLog2.ConversionSection = GlobalMethods.ConversionSections.Parties.ToString()
             conversionLog2.Type = GlobalMethods.EventType.Exception.ToString()
 
-            Dim conversionLogWitness2 As ConversionLog
-            conversionLogWitness2 = conversionLog2
-            logs.Add(conversionLogWitness2)
+            logs.Add(conversionLog2)
 
         End Try
         If logs.Any Then

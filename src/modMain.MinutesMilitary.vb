@@ -88,24 +88,24 @@ Partial Module modMain
             Validator.setPages(GlobalMethods.ParseInteger(GlobalMethods.GetDataField(odbcDataReader, "NumPages"), "NumPages", True, 0, logs, logTemplate), True, logs, logTemplate)
 
             Dim newDocument As Document = Validator.Validate(logs, logTemplate)
-            Dim rowCount As Integer = InsertDocRecord(conDest, newDocument)
+            Dim newDocID As Integer = InsertDocRecord(conDest, newDocument)
             ' The key, instrument link and event log are written only when the insert reports a
             ' row. Otherwise documentID stays 0.
-            If rowCount > 0 Then
+            If newDocID > 0 Then
                 ' This must follow InsertDocRecord and come before the key, parties and logs,
                 ' because all of them use this ID.
                 documentID = GlobalMethods.GetNewRecordID(conDest, "Documents")
-                Dim docId As String = GlobalMethods.GetDataField(odbcDataReader, docImageLinkField)
+                Dim imageLink As String = GlobalMethods.GetDataField(odbcDataReader, docImageLinkField)
 
                 Dim key As New ConversionKey()
                 key.DocID = documentID
-                key.DocumentID = docId
+                key.DocumentID = imageLink
                 key.Department = "Comm Minutes"
                 key.AttachmentID = String.Empty
                 DataController.ConversionKeyProvider.StoreConversionKey(key)
 
-                Dim docInstrumentRequested As DocumentInstrument = Validator.ValidateDocInstrument(documentID)
-                DataController.DocumentInstruments.StoreDocumentInstrument(docInstrumentRequested)
+                Dim docInstrument As DocumentInstrument = Validator.ValidateDocInstrument(documentID)
+                DataController.DocumentInstruments.StoreDocumentInstrument(docInstrument)
 
                 'Write to event log that record was imported
                 GlobalMethods.InsertEventLogs(conDest, documentID, logTemplate.DocNumber, 1, 0)
@@ -209,11 +209,11 @@ Partial Module modMain
             PartyValidator.setPartyType(partyType)
             PartyValidator.setDocID(iDocId)
 
-            Dim SuspectParty As New Domain.Party
-            SuspectParty = PartyValidator.Validate()
+            Dim party As New Domain.Party
+            party = PartyValidator.Validate()
 
-            If Not SuspectParty Is Nothing Then
-                DataController.Parties.StoreParty(SuspectParty)
+            If Not party Is Nothing Then
+                DataController.Parties.StoreParty(party)
             End If
         End If
 
@@ -236,11 +236,10 @@ Partial Module modMain
         destcmd.Connection = conDest
 
         Dim imagePath As String = frmMain.txtSrcImages.Text & String.Empty
-        ' Nonzero means a backslash is needed. An empty path or one already ending in "\" gets
-        ' none, so "C:\Img" becomes "C:\Img\Military Discharges" and an empty path gives the
-        ' relative folder "Military Discharges".
-        Dim imageFolderEndsWithSlash As Integer = If(String.IsNullOrEmpty(imagePath) OrElse imagePath.EndsWith("\"), 0, 1)
-        If (imageFolderEndsWithSlash) Then
+        ' A backslash is added only when the path is non-empty and lacks one, so "C:\Img"
+        ' becomes "C:\Img\Military Discharges" and an empty path gives the relative folder
+        ' "Military Discharges".
+        If Not (String.IsNullOrEmpty(imagePath) OrElse imagePath.EndsWith("\")) Then
             imagePath += "\"
         End If
 
@@ -286,20 +285,20 @@ Partial Module modMain
             status.incrementCount()
 
             status.UpdateStatus("Converting Military Doc# " & GlobalMethods.FixDocumentNumbers(GlobalMethods.GetDataField(dr, "DocNumber")), False)
-            Dim DocId As String = (GlobalMethods.GetDataField(dr, docImageLinkField))
+            Dim imageLink As String = GlobalMethods.GetDataField(dr, docImageLinkField)
             ' Each map is keyed by DocImageLink. A missing key throws KeyNotFoundException, which
             ' is caught and turned into Nothing, meaning this document has no names, mail-back
             ' address or notes; the New instance assigned first is always replaced.
             Dim nameMapData As Dictionary(Of String, String) = New Dictionary(Of String, String)
             Try
-                nameMapData = nameMap(DocId)
+                nameMapData = nameMap(imageLink)
             Catch ex As Exception
                 nameMapData = Nothing
             End Try
 
             Dim mailMapData As Dictionary(Of String, String) = New Dictionary(Of String, String)
             Try
-                mailMapData = mailMap(DocId)
+                mailMapData = mailMap(imageLink)
             Catch ex As Exception
                 mailMapData = Nothing
             End Try
@@ -307,7 +306,7 @@ Partial Module modMain
 
             Dim noteMapData As New List(Of String)
             Try
-                noteMapData = notesMap(DocId)
+                noteMapData = notesMap(imageLink)
             Catch ex As Exception
                 noteMapData = Nothing
             End Try
@@ -421,20 +420,20 @@ Partial Module modMain
             Validator.setPages(GlobalMethods.ParseInteger(GlobalMethods.GetDataField(odbcDataReader, "NumPages"), "NumPages", True, 0, logs, logTemplate), True, logs, logTemplate)
 
             Dim newDocument As Document = Validator.Validate(logs, logTemplate)
-            Dim rowCount As Integer = InsertDocRecord(conDest, newDocument)
-            If rowCount > 0 Then
+            Dim newDocID As Integer = InsertDocRecord(conDest, newDocument)
+            If newDocID > 0 Then
                 documentID = GlobalMethods.GetNewRecordID(conDest, "Documents")
-                Dim docId As String = GlobalMethods.GetDataField(odbcDataReader, docImageLinkField)
+                Dim imageLink As String = GlobalMethods.GetDataField(odbcDataReader, docImageLinkField)
 
                 Dim key As New ConversionKey()
                 key.DocID = documentID
-                key.DocumentID = docId
+                key.DocumentID = imageLink
                 key.Department = "Military"
                 key.AttachmentID = String.Empty
                 DataController.ConversionKeyProvider.StoreConversionKey(key)
 
-                Dim docInstrumentRequested As DocumentInstrument = Validator.ValidateDocInstrument(documentID)
-                DataController.DocumentInstruments.StoreDocumentInstrument(docInstrumentRequested)
+                Dim docInstrument As DocumentInstrument = Validator.ValidateDocInstrument(documentID)
+                DataController.DocumentInstruments.StoreDocumentInstrument(docInstrument)
 
                 'Write to event log that record was imported
                 GlobalMethods.InsertEventLogs(conDest, documentID, logTemplate.DocNumber, 1, 0)
@@ -471,11 +470,11 @@ Partial Module modMain
                             PartyValidator.setPartyType(partyType)
                             PartyValidator.setDocID(documentID)
 
-                            Dim SuspectParty As New Domain.Party
-                            SuspectParty = PartyValidator.Validate()
+                            Dim party As New Domain.Party
+                            party = PartyValidator.Validate()
 
-                            If Not SuspectParty Is Nothing Then
-                                DataController.Parties.StoreParty(SuspectParty)
+                            If Not party Is Nothing Then
+                                DataController.Parties.StoreParty(party)
                             End If
 
                         End If
@@ -489,34 +488,34 @@ Partial Module modMain
                             PartyValidator.setPartyType(partyType)
                             PartyValidator.setDocID(documentID)
 
-                            Dim SuspectParty As New Domain.Party
-                            SuspectParty = PartyValidator.Validate()
+                            Dim party As New Domain.Party
+                            party = PartyValidator.Validate()
 
-                            If Not SuspectParty Is Nothing Then
-                                DataController.Parties.StoreParty(SuspectParty)
+                            If Not party Is Nothing Then
+                                DataController.Parties.StoreParty(party)
                             End If
 
                         End If
                     End If
 
                     If documentID > 0 AndAlso docNoteList IsNot Nothing AndAlso docNoteList.Count > 0 Then
-                        For Each noteList In docNoteList
+                        For Each note In docNoteList
 
                             'NOTES NAME AS A GRANTEE
                             Dim PartyValidator As New PartiesValidator()
 
                             partyType = GranteePartyType
-                            PartyValidator.setPartyName(noteList, True, logs, logTemplate)
+                            PartyValidator.setPartyName(note, True, logs, logTemplate)
                             Dim partySortNumber As Integer = GlobalMethods.GetPartySort(conDest, documentID, partyType)
                             PartyValidator.setSortOrder(partySortNumber + 1)
                             PartyValidator.setPartyType(partyType)
                             PartyValidator.setDocID(documentID)
 
-                            Dim SuspectParty As New Domain.Party
-                            SuspectParty = PartyValidator.Validate()
+                            Dim party As New Domain.Party
+                            party = PartyValidator.Validate()
 
-                            If Not SuspectParty Is Nothing Then
-                                DataController.Parties.StoreParty(SuspectParty)
+                            If Not party Is Nothing Then
+                                DataController.Parties.StoreParty(party)
                             End If
                         Next
                     End If
