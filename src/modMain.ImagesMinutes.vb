@@ -333,17 +333,17 @@ Partial Module modMain
         destinationPath = cmdDest.ExecuteScalar & "\Images\"
 
         ' Both lookups are keyed by the document's image link.
-        Dim data As Dictionary(Of String, List(Of String)) = loadCommisionMinutesNamesData(conSrc, logs, comMinutesPartiesTable, "Commissioners Minutes Party Names")
+        Dim partyNames As Dictionary(Of String, List(Of String)) = loadCommisionMinutesNamesData(conSrc, logs, comMinutesPartiesTable, "Commissioners Minutes Party Names")
         Dim legalData As Dictionary(Of String, List(Of String)) = loadCommMinutesLegalNotesData(conSrc, comMinutesLegalTable, "Commissioners Minutes Legal Data")
-        Dim num As Integer = 0
+        Dim rowCount As Integer = 0
         sqlStr = "SELECT * FROM [Commissioner Courts_DOCS.TXT]"
         cmdSrc.CommandText = sqlStr
         daSrc.SelectCommand = cmdSrc
         ' The full table is filled only to get the row count for the status. The rows are then
         ' read again through the reader.
         daSrc.Fill(dtSrc)
-        num = dtSrc.Rows.Count
-        status = New Status(num)
+        rowCount = dtSrc.Rows.Count
+        status = New Status(rowCount)
         Dim dataReader = cmdSrc.ExecuteReader
         While (dataReader.Read)
             ' Unlike the images loop, a cancel here shows "Cancelled" in the status before
@@ -359,7 +359,7 @@ Partial Module modMain
             Try
                 ' A link with no party names throws KeyNotFoundException and leaves officials as
                 ' Nothing. The same happens for legal notes below.
-                officials = data.Item(link)
+                officials = partyNames.Item(link)
             Catch ex As Exception
                 officials = Nothing
             End Try

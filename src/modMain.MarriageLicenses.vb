@@ -45,7 +45,7 @@ Partial Module modMain
 
         Dim grantorList As New List(Of String)
         Dim granteeList As New List(Of String)
-        Dim dictionaryHolderTemp As New Dictionary(Of String, List(Of String))
+        Dim partyLists As New Dictionary(Of String, List(Of String))
         ' The cancel box is checked before each row. A cancelled run still falls through and
         ' stores the group it was building.
         While odbcDataReader.Read And Not frmMain.CheckBoxCancel.Checked
@@ -66,10 +66,10 @@ Partial Module modMain
             ' A new link closes the previous group. The empty check stops a group from being
             ' closed before the first row has been read.
             If Not (docImageLink.Equals(beforeImageLink)) And Not (beforeImageLink.Equals("")) Then
-                dictionaryHolderTemp = New Dictionary(Of String, List(Of String))
-                dictionaryHolderTemp.Add(sGrantorNameField, grantorList)
-                dictionaryHolderTemp.Add(sGranteeNameField, granteeList)
-                namesLookup.Add(beforeImageLink, dictionaryHolderTemp)
+                partyLists = New Dictionary(Of String, List(Of String))
+                partyLists.Add(sGrantorNameField, grantorList)
+                partyLists.Add(sGranteeNameField, granteeList)
+                namesLookup.Add(beforeImageLink, partyLists)
                 grantorList = New List(Of String)
                 granteeList = New List(Of String)
             End If
@@ -87,10 +87,10 @@ Partial Module modMain
         End While
         ' Stores the last group, which the loop never closes. On an empty table this adds one
         ' entry under an empty key with two empty lists.
-        dictionaryHolderTemp = New Dictionary(Of String, List(Of String))
-        dictionaryHolderTemp.Add(sGrantorNameField, grantorList)
-        dictionaryHolderTemp.Add(sGranteeNameField, granteeList)
-        namesLookup.Add(beforeImageLink, dictionaryHolderTemp)
+        partyLists = New Dictionary(Of String, List(Of String))
+        partyLists.Add(sGrantorNameField, grantorList)
+        partyLists.Add(sGranteeNameField, granteeList)
+        namesLookup.Add(beforeImageLink, partyLists)
         odbcDataReader.Close()
         commandSrc.Dispose()
         Return namesLookup

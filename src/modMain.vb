@@ -840,16 +840,16 @@ Partial Module modMain
         Dim subValidator As New SubdivisionsValidator
         Dim sSubCode As String
         Dim sSubName As String
-        Dim sub1 As Subdivision
+        Dim subdivision As Subdivision
 
         ' The name is set before the code, which follows the order the validator receives them in.
         sSubName = GetDataField(dr, subdivNameField)
         subValidator.setSubdivisionName(sSubName)
         sSubCode = GetDataField(dr, subdivCodeField)
         subValidator.setSubdivisionCode(sSubCode)
-        sub1 = subValidator.Validate()
+        subdivision = subValidator.Validate()
 
-        InsertSubdivision(sub1)
+        InsertSubdivision(subdivision)
 
         If conversionLogs.Any() Then
             ConversionLogProvider.StoreConversionLogs(conversionLogs)
